@@ -10,6 +10,13 @@ Namespace ActionArea
 Public Class CActionAreaEventData
     Inherits CCommonGUIEventData
 
+    ''' <summary>
+    ''' The ChangeEvents number of a button click.
+    ''' </summary>
+    Public Enum Action
+        ButtonClicked = 23
+    End Enum
+
 #Region " Private members "
 
     Private m_Button As ActionAreaButton

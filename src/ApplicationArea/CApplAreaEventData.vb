@@ -9,6 +9,15 @@ Public Class CApplAreaEventData
     Inherits CCommonGUIEventData
     Implements IGUIApplicationArea
 
+    ''' <summary>
+    ''' The ChangeEvents numbers of the events this class carries from the area.
+    ''' </summary>
+    Public Enum Action
+        ParameterAction = 17
+        ParameterUpdateAll = 20
+        SetParameterValue = 21
+    End Enum
+
 #Region " Constructors and Destructors "
     Public Sub New(ByVal aEventId As Integer)
 

@@ -518,7 +518,7 @@ Partial Public Class CApplicationArea
             ' An exception is traced as Information and shown on pnlApplArea's label. Nothing is
             ' returned, and InitializeExternControl still builds an extern panel that shows its
             ' own error.
-            Me.Trace(ex.Message, CurrentMethod, ITracer.RTSeverity.Information)
+            Me.GUITrace(ex.Message, CurrentMethod, ITracer.RTSeverity.Information)
             If Me.pnlApplArea.MessageLabel IsNot Nothing Then
                 Me.pnlApplArea.MessageLabel.ShowErrorMessage("Cannot access extern control !" + Environment.NewLine _
                                   + ex.Message _

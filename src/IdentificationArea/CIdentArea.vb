@@ -331,10 +331,10 @@ Partial Public Class CIdentArea
                 confType = System.Enum.GetName(GetType(TableNames), TableNames.SKIN)
 
                 If confTypeExist Then
-                    ChangedGUI(New CGUIControlEventData(String.Format(CGUIMessages(CGUIMessages.Keys.UnknownConf), confType, property_name), _
+                    ChangedGUI(New CGUIControlEventData(String.Format(CGUIMessages.Item(CGUIMessages.Keys.UnknownConf), confType, property_name), _
                                                         System.Reflection.MethodBase.GetCurrentMethod, ITracer.RTSeverity.WARNING), Me)
                 Else
-                    ChangedGUI(New CGUIControlEventData(String.Format(CGUIMessages(CGUIMessages.Keys.UnknownConfType), confType, property_name), _
+                    ChangedGUI(New CGUIControlEventData(String.Format(CGUIMessages.Item(CGUIMessages.Keys.UnknownConfType), confType, property_name), _
                                                         System.Reflection.MethodBase.GetCurrentMethod, ITracer.RTSeverity.INFO), Me)
                 End If
             End If

@@ -110,6 +110,8 @@ Namespace StatusBar
     Public Enum ProgressStates
         None
         ProgressActive
+        Invisible
+        Visible
     End Enum
 
     Public Enum DirectModeStates

@@ -336,7 +336,8 @@ Public Class CToolBar
 
         SetToolBarButtonIcon(aToolBarButton, Me.ToolBar1, newSysToolBarButton)
 
-        newSysToolBarButton.DropDownMenu = aToolBarButton.DropDownMenu
+        ' Mono refuses Nothing here; a button without a menu keeps none.
+        If aToolBarButton.DropDownMenu IsNot Nothing Then newSysToolBarButton.DropDownMenu = aToolBarButton.DropDownMenu
         Return newSysToolBarButton
     End Function
 

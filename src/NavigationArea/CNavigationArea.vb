@@ -1,0 +1,7 @@
+Namespace NavigationArea
+
+    Public Class CNavigationArea
+        Inherits CCommonGUIColleague
+    End Class
+
+End Namespace
