@@ -27,14 +27,14 @@ Namespace StatusBar
           For Each panel As CPanel In m_Panels
             For Each state As CState In panel.ConfiguredStates
               If Not state.Icon Is Nothing Then
-                'The Bitmap.GetHicon does not dispose the icon handle, so we need to call 'DestroyIcon'
-                Dim iconDestroyed As Boolean = DestroyIcon(state.Icon.Handle)
+                'The state's icon owns its handle (GetIcon copied it from the GetHicon handle)
+                state.Icon.Dispose()
                 state.Icon = Nothing
               End If
 
               If Not state(CState.Icons.Icon2) Is Nothing Then
-                'The Bitmap.GetHicon does not dispose the icon handle, so we need to call 'DestroyIcon'
-                Dim iconDestroyed As Boolean = DestroyIcon(state(CState.Icons.Icon2).Handle)
+                'The second icon owns its handle too
+                state(CState.Icons.Icon2).Dispose()
                 state.SetIcon(Nothing, CState.Icons.Icon2, state.AnimatedIcon)
               End If
 
