@@ -1,5 +1,8 @@
 Imports MIDETRA.DTM.GUI.Controls
 
+' WinForms under Mono wants one UI thread: the tests run one after another.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class ControlTests
 
     <Fact>

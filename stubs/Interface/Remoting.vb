@@ -80,6 +80,10 @@ Namespace Global.MIDETRA.DTM.GUI.[Interface].Remoting
         ReadOnly Property ValueIconIndex() As Integer
         Property ProtectedByEdit() As Boolean
         Sub DoPostEdit()
+        ' Read by the parameter grid: the state image, the action button and the read-only cells.
+        ReadOnly Property State() As ParameterState
+        ReadOnly Property IsAction() As Boolean
+        ReadOnly Property IsWriteable() As Boolean
     End Interface
 
     Public Interface IGUIExternalControl
