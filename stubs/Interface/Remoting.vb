@@ -64,6 +64,9 @@ Namespace Global.MIDETRA.DTM.GUI.[Interface].Remoting
         Function DoPostEdit() As Boolean
         Function DoPreEdit() As Boolean
         Function GetExternalControl() As IGUIExternalControl
+        ' Read by the navigation tree: the node's text and its sub-groups (IGUINavigationNode).
+        ReadOnly Property Label() As String
+        ReadOnly Property ChildNodes() As System.Collections.ArrayList
     End Interface
 
     Public Interface IGUINodeItem
