@@ -468,12 +468,8 @@ Namespace StatusBar
                     ' panels. The panel interiors are left to OnDrawItem.
                     rectClientPanel = Me.GetPanelClientRectangle(new_panel, m_PanelBorderTopWidth, m_PanelBorderGapWidth)
 
+                    ' The border ring is excluded too: under Mono OnDrawItem has drawn it before.
                     new_rect = rectClientPanel
-                    If (m_PanelBorderStyle <> StatusBarPanelBorderStyle.None) Then
-                        ' With a border, the excluded area is inset by 1. The border ring is
-                        ' therefore cleared here and redrawn as a sunken border by OnDrawItem.
-                        new_rect = Rectangle.Inflate(rectClientPanel, -1, -1)
-                    End If
 
                     e.Graphics.ExcludeClip(new_rect)
                 Next new_panel
@@ -497,9 +493,9 @@ Namespace StatusBar
             End If
 
 
-            ' Draws through its own Graphics rather than the event's. It is disposed in Finally
-            ' after the DrawItem handlers return, so handlers must not keep it.
-            Dim grfx As Graphics = Me.CreateGraphics()
+            ' Draws through the event's Graphics (a CreateGraphics drawing is painted over under
+            ' Mono). Its clip is reset in Finally after the DrawItem handlers return.
+            Dim grfx As Graphics = sbdievent.Graphics
             Try
                 Dim RcClientPanel As Rectangle = Me.GetPanelClientRectangle(sbdievent.Panel, m_PanelBorderTopWidth, m_PanelBorderGapWidth)
 
@@ -529,7 +525,7 @@ Namespace StatusBar
                 MyBase.OnDrawItem(sbdievent)
             Finally
                 If (Not (grfx) Is Nothing) Then
-                    grfx.Dispose()
+                    grfx.ResetClip()
                 End If
             End Try
         End Sub  'OnDrawItem
