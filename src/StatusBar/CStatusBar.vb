@@ -747,8 +747,8 @@ Namespace StatusBar
 
         End Select
         If Not isConfigured Then
-          ' Both messages name the base table and the offending key.
-          Dim tabName As String = System.Enum.GetName(GetType(TableNames), TableNames.BaseTable)
+          ' Both messages name the table the entries come from and the offending key.
+          Dim tabName As String = System.Enum.GetName(GetType(TableNames), TableNames.StatusBarButtons)
           If isNamingError Then
             ChangedGUI(New CGUIControlEventData(System.String.Format(CGUIMessages.Item(CGUIMessages.Keys.InvalidConfigurationEntryName), tabName, El), System.Reflection.MethodBase.GetCurrentMethod, Global.MIDETRA.DTM.[Global].Tracing.ITracer.RTSeverity.Warning), Me)
           Else
