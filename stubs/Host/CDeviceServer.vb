@@ -53,7 +53,12 @@ Namespace Global.HostStandIn
             server.m_Mirror = New CDeviceMirror(server)
             server.m_Mirror.Level = Integer.Parse(Attr(device, "userLevel", "0"))
             Dim actions As New List(Of XElement)
+            ' The first top-level group is the navigation root; further ones (e.g. _MAIN) are
+            ' reached by key only.
             server.m_Root = server.ReadGroup(device.Element("group"), Nothing, actions)
+            For Each element As XElement In device.Elements("group").Skip(1)
+                server.ReadGroup(element, Nothing, actions)
+            Next
             For Each element As XElement In actions
                 server.ResolveAction(element)
             Next
@@ -176,11 +181,15 @@ Namespace Global.HostStandIn
             Return group.GetParameter(aPath.Substring(dot + 1))
         End Function
 
-        ''' <summary>The text of a key for the current language, else the key itself.</summary>
+        ''' <summary>
+        ''' The text of a key for the current language, else the one without a language, else the
+        ''' key itself.
+        ''' </summary>
         Private Function Text(ByVal aElementName As String, ByVal aKey As String) As String
-            For Each element As XElement In m_Texts
-                If element.Name = aElementName AndAlso Attr(element, "key") = aKey AndAlso _
-                   (Attr(element, "language").Length = 0 OrElse Attr(element, "language") = Language.ToString()) Then Return Attr(element, "value")
+            For Each language As String In New String() {Me.Language.ToString(), ""}
+                For Each element As XElement In m_Texts
+                    If element.Name = aElementName AndAlso Attr(element, "key") = aKey AndAlso Attr(element, "language") = language Then Return Attr(element, "value")
+                Next
             Next
             Return aKey
         End Function
@@ -230,8 +239,9 @@ Namespace Global.HostStandIn
             Return Text("text", aKey)
         End Function
 
-        ''' <summary>The texts of the keys, in their order.</summary>
+        ''' <summary>The texts of the keys, in their order (all texts for Nothing).</summary>
         Public Function GetDictionaryTexts(ByVal aDictionary As String, ByVal aKeys() As String) As String() Implements IGUIDataServer.GetDictionaryTexts
+            If aKeys Is Nothing Then aKeys = (From element In m_Texts Where element.Name = "dictionary" Select Attr(element, "key")).Distinct().ToArray()
             Dim texts(aKeys.Length - 1) As String
             For i As Integer = 0 To aKeys.Length - 1
                 texts(i) = Text("dictionary", aKeys(i))
