@@ -186,9 +186,9 @@ Namespace Global.HostStandIn
         ''' key itself.
         ''' </summary>
         Private Function Text(ByVal aElementName As String, ByVal aKey As String) As String
-            For Each language As String In New String() {Me.Language.ToString(), ""}
+            For Each id As String In New String() {Language.ToString(), ""}
                 For Each element As XElement In m_Texts
-                    If element.Name = aElementName AndAlso Attr(element, "key") = aKey AndAlso Attr(element, "language") = language Then Return Attr(element, "value")
+                    If element.Name = aElementName AndAlso Attr(element, "key") = aKey AndAlso Attr(element, "language") = id Then Return Attr(element, "value")
                 Next
             Next
             Return aKey
