@@ -16,7 +16,7 @@ Partial Class CToolBar
             
             For Each tempToolBarButton As CToolBarButton In m_ToolBarButtons
                 If tempToolBarButton.Icon IsNot Nothing Then
-                    DestroyIcon(tempToolBarButton.Icon.Handle)
+                    tempToolBarButton.Icon.Dispose()
                 End If
             Next
             
