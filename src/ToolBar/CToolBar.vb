@@ -581,14 +581,13 @@ Public Class CToolBar
                 Case "BUTTON_VISIBLE"
                     ' Set the visible property of the toolbar buttons.
                     ' e.g. BUTTON_VISIBLE = ShowIdentArea, ShowNavigationArea, Separator1
-                    tempFieldArray = (iValueString.Replace("_", "")).Replace(" ", "").Split( _
+                    tempFieldArray = (iValueString.ToUpper.Replace("_", "")).Replace(" ", "").Split( _
                         New Char() {","})
                     ' Set to false for all buttons in the list of the enumeration
                     For Each iToolBarButton In m_ToolBarButtons
-                        ' Separators and spaces are stripped, so SHOW_IDENT_AREA becomes
-                        ' SHOWIDENTAREA and matches the upper-cased key of ShowIdentArea. The
-                        ' match is case-sensitive. Every button not listed, separators included,
-                        ' is hidden.
+                        ' Fields are upper-cased and stripped of underscores and spaces, so
+                        ' SHOW_IDENT_AREA and ShowIdentArea both match the upper-cased key of
+                        ' ShowIdentArea. Every button not listed, separators included, is hidden.
                         i = Array.IndexOf(tempFieldArray, iToolBarButton.Key.ToUpper)
                         iToolBarButton.Visible = (i >= 0)
                     Next
@@ -688,6 +687,8 @@ Public Class CToolBar
                                 End If
 
                             Next
+                            ' No usable interval: the entry is reported below.
+                            If iDropDownMenu.MenuItems.Count = 0 Then Exit Select
                             If Not tempDefault Then
                                 iDropDownMenu.MenuItems.Item(0).Checked = True
                                 m_CyclicRefreshSecDefault = tempIntervalDouble
@@ -801,6 +802,7 @@ Public Class CToolBar
                 ' Set UserLevel
                 Dim iEventData As CGUIControlEventData = CType(aEventData, CGUIControlEventData)
                 Me.m_UserLevel = iEventData.UserLevel
+                Me.SetToolBarButtonsEnableState(Me.m_Locked, Me.m_Disabled, Me.m_CommunicationIsSet)
             Case 5
                 ' nothing to do since the tool bar already has a change state
             Case 2
