@@ -211,9 +211,8 @@ Public Class CActionArea
             Case GUIEventCodes.UserLevelChanged
                 Dim lUserEvenData As CGUIControlEventData
                 lUserEvenData = CType(aEventData, CGUIControlEventData)
-                ' The level is only stored here. The buttons take it into account on the next
-                ' lock, selection or configuration event.
                 Me.m_UserLevel = lUserEvenData.UserLevel
+                UpdateActionButtons(Me.m_SelectedNode, Me.m_NavigationRootNode)
             Case GUIEventCodes.Lock
                 m_Locked = True
                 UpdateActionButtons(Me.m_SelectedNode, Me.m_NavigationRootNode)
