@@ -47,7 +47,8 @@ Namespace Global.MIDETRA.DTM.GUI.Pattern.Mediator
             eGUI_EV_R_ToolBarButtonChanged = 5
             eGUI_EV_ValueIconIndexDefined = 15
             eGUI_EV_UpdateAdditionalInfoLine = 16
-            eGUI_EV_HelpSettingChanged = 36
+            ' No sender: SetLanguage re-reads the texts with event 1.
+            eGUI_EV_HelpSettingChanged = 1001
         End Enum
 
     End Class
