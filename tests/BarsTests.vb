@@ -95,6 +95,7 @@ Public Class BarsTests
         File.Delete(s_Marker)
         Script("bars_help.sh")
         Using fx As CFixture = CFixture.Open(Device(aIdent:="deviceUrl='" & Script("bars_link.sh") & "' companyUrl='bars_none.txt'"))
+            Assert.Equal(40, fx.Control.IdentificationArea.DeviceImage.Image.Width)
             Assert.True(fx.Control.ToolBar.Buttons("OpenHelp").Enabled)
             Choose(fx.Control.ToolBar, "OpenHelp", 0)
             Assert.Equal("bars_help.sh", Opened().Trim())
@@ -145,15 +146,19 @@ Public Class BarsTests
     <Fact>
     Public Sub LanguageRereadsTheDictionaryTexts()
         Dim texts As String = "<dictionary key='GuiIdDevNameLabel' value='Device'/><dictionary key='GuiIdDevNameLabel' value='Gerät' language='1031'/>" & _
-            "<dictionary key='GuiTbReadParameterToolTip' value='Lesen' language='1031'/><dictionary key='GuiAcBtnCloseTxt' value='Schließen' language='1031'/>"
+            "<dictionary key='GuiTbReadParameterToolTip' value='Lesen' language='1031'/><dictionary key='GuiAcBtnCloseTxt' value='Schließen' language='1031'/>" & _
+            "<dictionary key='GuiTbCyclicRefreshStopToolTip' value='Anhalten' language='1031'/>"
         Using fx As CFixture = CFixture.Open(Device(texts))
             Dim info As IdentificationArea.CIdentAreaInformation = fx.Control.IdentificationArea.DeviceInformation
             Assert.Equal("Device", info.Line1.Label)
+            fx.Gui.SetCommunication(True)
+            Press(fx.Control.ToolBar, "CyclicRefresh")
             fx.Server.Language = 1031
             Assert.True(fx.Gui.SetLanguage(1031))
             Assert.Equal("Gerät", info.Line1.Label)
             Assert.Equal("Lesen", fx.Control.ToolBar.Buttons("ReadParameter").ToolTipText)
             Assert.Equal("Schließen", Part(Of Button)(fx.Control.ActionArea, "cmdClose").Text)
+            Assert.Equal("Anhalten (2 sec)", fx.Control.ToolBar.Buttons("CyclicRefresh").ToolTipText)
             ' The third line still shows the additional information.
             Assert.Equal("Pressure (P)", info.Line3.Label)
             Assert.Equal("2.5 [bar]", info.Line3.Text)
@@ -232,6 +237,16 @@ Public Class BarsTests
             For Each entry As String In New String() {"ADD_INFO_UPDATE_FLASH_FORECOLOR", "C_UNKNOWN", "CYCLIC_REFRESH_SECONDS", "IGNORE_DISABLING", "T_UNKNOWN", "BUTTON_FORECOLOR", "A_UNKNOWN", "FRAME_WIDTH"}
                 Assert.Matches("MIDETRADTMGUIControls SetConfiguration:.*" & entry, fx.Traces)
             Next
+        End Using
+        tables = "<table name='DeviceCommands'><entry key='CYCLIC_REFRESH_SECONDS' value='1, 2D, 5'/><entry key='IGNORE_DISABLING' value=' true '/></table>"
+        Using fx As CFixture = CFixture.Open(Device(tables))
+            Dim cyclic As CToolBarButton = fx.Control.ToolBar.Buttons("CyclicRefresh")
+            Assert.Equal(New String() {"1 sec", "2 sec", "5 sec"}, cyclic.DropDownMenu.MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text).ToArray())
+            Assert.True(cyclic.DropDownMenu.MenuItems(1).Checked)
+            Assert.Equal(2000, fx.Control.ToolBar.GetCyclicRefreshInterval())
+            fx.Gui.SetCommunication(True)
+            fx.Gui.Disable()
+            Assert.True(fx.Control.ToolBar.Buttons("ReadParameter").Enabled)
         End Using
     End Sub
 

@@ -413,8 +413,9 @@ Public Class CToolBar
             If iToolBarButton.Style <> ToolBarButtonStyle.Separator Then
                 iToolBarButtonKey = iToolBarButton.Key
                 ' Texts are looked up by the position of their key in m_DictKeys, so the returned
-                ' array must have the same order as the key array.
-                iToolBarButton.ToolTipText = m_DictLangTexts(Array.IndexOf(m_DictKeys, ToolBarBtnDictKey(iToolBarButtonKey)))
+                ' array must have the same order as the key array. A running cyclic refresh keeps
+                ' its "Stop" text.
+                iToolBarButton.ToolTipText = m_DictLangTexts(Array.IndexOf(m_DictKeys, ToolBarBtnDictKey(iToolBarButtonKey & If(iToolBarButton.Pushed And iToolBarButtonKey = ToolBarButtons.CyclicRefresh.ToString, "Stop", ""))))
 
                 ' ToolBarButtons with dropdown menu
                 If Not iToolBarButton.DropDownMenu Is Nothing AndAlso _
