@@ -50,6 +50,7 @@ Partial Public Class CApplicationArea
     Private m_IgnoreDisabling As Boolean
 
     Private m_ParameterActionActive As Boolean
+    Private m_DisableRequested As Boolean
 
     Private m_SplitterMoving As Boolean = False
     Private m_SplitterBackcolor As Color
@@ -496,6 +497,7 @@ Partial Public Class CApplicationArea
             m_PanelParameterGrid.Name = "pnlParameterGrid"
             Me.Controls.Add(m_PanelParameterGrid)
             m_PanelParameterGrid.Locked = m_Locked
+            m_PanelParameterGrid.CommunicationSet = m_CommunicationSet
 
             If Not m_ParametersControlRegistered Then
                 m_ParametersControlRegistered = RegisterParametersControl(m_GUIMirror, aSelTreeNode)
@@ -1113,8 +1115,11 @@ Partial Public Class CApplicationArea
                 UpdateEnabled(False)
 
             Case UIEvents.ActionEnds
-                UpdateEnabled(True)
-                m_ParameterActionActive = False
+                ' 19 also follows a done call with another id, which leaves the GUI disabled (40).
+                If Not m_DisableRequested Then
+                    UpdateEnabled(True)
+                    m_ParameterActionActive = False
+                End If
                 UpdateParameterActionDone()
 
             Case UIEvents.GlobalClose 'sent from NavigationsArea
@@ -1165,9 +1170,11 @@ Partial Public Class CApplicationArea
                 UpdateLocked(False)
 
             Case UIEvents.Disable_Requested
+                m_DisableRequested = True
                 UpdateEnabled(False)
 
             Case UIEvents.Enable_Requested
+                m_DisableRequested = False
                 UpdateEnabled(True)
 
         End Select
