@@ -30,17 +30,18 @@ Public Class CFixture
     Private Shared s_ExceptionModeSet As Boolean
 
     Public ReadOnly Form As New Form
-    Public ReadOnly Control As New CGUIControl
+    Public ReadOnly Control As CGUIControl
     Public ReadOnly Server As CDeviceServer
     Public ReadOnly InitResult As Boolean
     Private ReadOnly m_Listener As New CTraceCollector
 
-    ''' <summary>Opens a device description (XML text), by default DefaultDevice.</summary>
-    Public Shared Function Open(Optional ByVal aXml As String = DefaultDevice) As CFixture
-        Return New CFixture(aXml)
+    ''' <summary>Opens a device description (XML text), by default DefaultDevice, on aControl (a host's derived control) or a plain CGUIControl.</summary>
+    Public Shared Function Open(Optional ByVal aXml As String = DefaultDevice, Optional ByVal aControl As CGUIControl = Nothing) As CFixture
+        Return New CFixture(aXml, If(aControl, New CGUIControl))
     End Function
 
-    Private Sub New(ByVal aXml As String)
+    Private Sub New(ByVal aXml As String, ByVal aControl As CGUIControl)
+        Control = aControl
         If Not s_ExceptionModeSet Then
             s_ExceptionModeSet = True
             Try

@@ -8,7 +8,7 @@ Imports MIDETRA.DTM.GUI.Interface.Remoting
 Namespace Global.HostStandIn
 
     Public Class CDeviceGroup
-        Implements IGUINavigationNode
+        Implements IGUINavigationNode, IGUIExternalControl
 
 #Region "Fields"
         Private m_Key As String
@@ -119,11 +119,8 @@ Namespace Global.HostStandIn
             End Get
         End Property
 
-        Public ReadOnly Property IsControl() As Boolean Implements IGUINavigationNode.IsControl
-            Get
-                Return False
-            End Get
-        End Property
+        ''' <summary>The group is shown by an external control; it is its own descriptor.</summary>
+        Public Property IsControl() As Boolean Implements IGUINavigationNode.IsControl
 
         Public Property CommRequestedByGuiId() As String Implements IGUINavigationNode.CommRequestedByGuiId
             Get
@@ -199,7 +196,7 @@ Namespace Global.HostStandIn
         End Function
 
         Public Function GetExternalControl() As IGUIExternalControl Implements IGUINavigationNode.GetExternalControl
-            Return Nothing
+            Return If(IsControl, Me, Nothing)
         End Function
 #End Region
 

@@ -81,6 +81,7 @@ Namespace Global.HostStandIn
             If key.Length = 0 OrElse m_Groups.ContainsKey(key) Then Throw New FormatException("Group key '" & key & "' is empty or repeated.")
             Dim group As New CDeviceGroup(key, Attr(aElement, "label", key), aParent, IsTrue(Attr(aElement, "direct")))
             m_Groups(key) = group
+            group.IsControl = IsTrue(Attr(aElement, "control"))
             For Each element As XElement In aElement.Elements()
                 If element.Name = "group" Then
                     ReadGroup(element, group, aActions)
