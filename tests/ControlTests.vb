@@ -40,4 +40,15 @@ Public Class ControlTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnAreaThatRefusesToCloseKeepsTheGuiOpen()
+        Using fx As CFixture = CFixture.Open(CFixture.DefaultDevice.Replace("value='PT-4711'", "value='PT-4711' state='InvalidModified'"))
+            Assert.False(fx.Control.ExitGUIControl())
+            Assert.NotNull(fx.Control.ApplicationArea.Mediator)
+            fx.Control.AllowFinalPrepareToRelease()
+            Assert.True(fx.Control.ExitGUIControl())
+            Assert.Null(fx.Control.ApplicationArea.Mediator)
+        End Using
+    End Sub
+
 End Class
