@@ -198,20 +198,14 @@ Public Class BarsTests
     <Fact>
     Public Sub ActionAreaButtonsFollowDirectModeAndReachActionUpdateGUI()
         For Each direct As String In New String() {"false", "true"}
-            Using form As New Form, server As CDeviceServer = CDeviceServer.Parse(Device(aRoot:="direct='" & direct & "'", aLevel:=2), s_Dir)
-                Dim gui As New CActionGUI
-                server.Control = gui
-                form.Controls.Add(gui)
-                form.Show()
-                Assert.True(CType(gui, IGUIControl).Init(server))
+            Dim gui As New CActionGUI
+            Using fx As CFixture = CFixture.Open(Device(aRoot:="direct='" & direct & "'", aLevel:=2), gui)
                 Dim ok As Button = Part(Of Button)(gui.ActionArea, "cmdOk")
                 Dim close As Button = Part(Of Button)(gui.ActionArea, "cmdClose")
                 Assert.Equal(direct = "false", ok.Visible)
                 Assert.Equal(direct = "true", close.Visible)
                 If ok.Visible Then ok.PerformClick() Else close.PerformClick()
                 Assert.Equal(If(ok.Visible, ActionAreaButton.OK, ActionAreaButton.Close_), gui.Clicked.Single())
-                CType(gui, IGUIControl).AllowFinalPrepareToRelease()
-                gui.ExitGUIControl()
             End Using
         Next
     End Sub
