@@ -228,8 +228,10 @@ Public Class BarsTests
                 If button.Visible Then shown.Add(button.Key)
             Next
             Assert.Equal(New String() {"ShowIdentArea", "ReadParameter", "CyclicRefresh"}, shown.ToArray())
-            For Each entry As String In New String() {"ADD_INFO_UPDATE_FLASH_FORECOLOR", "C_UNKNOWN", "CYCLIC_REFRESH_SECONDS", "IGNORE_DISABLING", "T_UNKNOWN", "BUTTON_FORECOLOR", "A_UNKNOWN", "FRAME_WIDTH"}
-                Assert.Matches("MIDETRADTMGUIControls SetConfiguration:.*" & entry, fx.Traces)
+            For Each entry As String In New String() {"Companies.*ADD_INFO_UPDATE_FLASH_FORECOLOR", "Companies.*C_UNKNOWN", "DeviceCommands.*CYCLIC_REFRESH_SECONDS", _
+                                                      "DeviceCommands.*IGNORE_DISABLING", "DeviceCommands.*T_UNKNOWN", "ActionAreaButtons.*BUTTON_FORECOLOR", _
+                                                      "ActionAreaButtons.*A_UNKNOWN", "Configuration.*FRAME_WIDTH"}
+                Assert.Matches("MIDETRADTMGUIControls SetConfiguration:Table " & entry, fx.Traces)
             Next
         End Using
         tables = "<table name='DeviceCommands'><entry key='CYCLIC_REFRESH_SECONDS' value='1, 2D, 5'/><entry key='IGNORE_DISABLING' value=' true '/></table>"

@@ -170,7 +170,7 @@ Public Class CActionArea
             End Select
 
             If Not bProcessed Then
-                Dim sControlName As String = System.Enum.GetName(GetType(TableNames), TableNames.CONTROL)
+                Dim sControlName As String = System.Enum.GetName(GetType(TableNames), TableNames.ActionAreaButtons)
                 If bUnknown Then
                     ChangedGUI(New CGUIControlEventData(String.Format(CGUIMessages.Item(CGUIMessages.Keys.UnknownConfigEntry), sControlName, lEntryName), System.Reflection.MethodBase.GetCurrentMethod, ITracer.RTSeverity.warning), Me)
                 Else

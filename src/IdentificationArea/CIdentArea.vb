@@ -327,8 +327,8 @@ Partial Public Class CIdentArea
             ' if it is a known configuration type but unknown configuration item
             ' or it is unknown-configuration type
             If Not confItemExist Then
-                ' Every message from this method names the SKIN table as the configuration type.
-                confType = System.Enum.GetName(GetType(TableNames), TableNames.SKIN)
+                ' Every message from this method names the Companies table the entries come from.
+                confType = System.Enum.GetName(GetType(TableNames), TableNames.Companies)
 
                 If confTypeExist Then
                     ChangedGUI(New CGUIControlEventData(String.Format(CGUIMessages.Item(CGUIMessages.Keys.UnknownConf), confType, property_name), _

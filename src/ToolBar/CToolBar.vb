@@ -720,7 +720,7 @@ Public Class CToolBar
             ' Could everything be set ?
             If Not iBoolFound Then
                 ' Get name of the configuration table.
-                iInfo = System.Enum.GetName(GetType(TableNames), TableNames.Tb_Gui_Configuration)
+                iInfo = System.Enum.GetName(GetType(TableNames), TableNames.DeviceCommands)
                 ' An unknown key is reported at debug severity. A known key whose value was
                 ' rejected is reported as a warning.
                 If iIntFound Then
