@@ -1015,8 +1015,9 @@ Public Class CToolBar
                     ' Change the picture and toolbar button style for read/write all parameter
 
                     If tempSysToolBarButton.Pushed Then
-                        ' Deactivate dropdown functionality while button is pressed
-                        tempSysToolBarButton.DropDownMenu = Nothing
+                        ' Deactivate dropdown functionality while button is pressed (an empty menu:
+                        ' Mono refuses Nothing)
+                        tempSysToolBarButton.DropDownMenu = New ContextMenu
                     Else
                         ' While pushed, the drop-down is detached, so its arrow cannot open the
                         ' menu again.
