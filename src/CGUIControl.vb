@@ -1308,6 +1308,8 @@ Partial Public Class CGUIControl
 
         'set after state set by GUIDBModel
         m_ReStartCyclicRefreshTimer.Interval = 1000
+        ' Elapsed must run on the UI thread, where the tool bar and the mirror are used.
+        m_ReStartCyclicRefreshTimer.SynchronizingObject = m_SyncInvoke
         m_ReStartCyclicRefreshTimer.Start()
 
     End Sub
