@@ -902,8 +902,9 @@ Public Class CToolBar
         ' Event 5 carries the clicked button's state to the other areas.
         Dim iEventData As New CToolBarEventData(5, aToolBarButton)
 
-        If ChangedGUI(iEventData, Me) = CGUIEventData.eResult.NotChanged Then
+        If ChangedGUI(iEventData, Me) = CGUIEventData.eResult.NotChanged AndAlso aToolBarButton.Pushed Then
             ' No other GUI area could change to an optained state
+            aToolBarButton.Pushed = False
         End If
     End Sub
 
