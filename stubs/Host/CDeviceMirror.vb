@@ -194,7 +194,8 @@ Namespace Global.HostStandIn
                 Return True
             End If
             Dim group As CDeviceGroup = m_Server.FindGroup(aGroupId)
-            If group Is Nothing Then Return False
+            ' The device is busy while a read, write or action is pending.
+            If group Is Nothing OrElse m_Pending.Count > 0 Then Return False
             m_CyclicGroups(aCyclicRefreshId) = group
             If timer Is Nothing Then
                 timer = New Timer
