@@ -1,0 +1,219 @@
+Imports System.Reflection
+Imports HostStandIn
+Imports MIDETRA.DTM.GUI.Controls
+Imports MIDETRA.DTM.GUI.Interface.Remoting
+
+''' <summary>
+''' Jobs 4, 5, 6, 7, 11 and 19: read, write, cyclic refresh, print, going offline and closing
+''' during a transfer, from the tool bar through CGUIControl to the stand-in host and back.
+''' The default device holds MEAS.PV = 1.5 in the cache and 2.5 in the device.
+''' </summary>
+Public Class CommunicationTests
+
+    Private Const Intervals As String = "<table name='DeviceCommands'><entry key='CYCLIC_REFRESH_SECONDS' value='0.05D, 1'/></table>"
+
+    Private Shared Function Device(ByVal aOldCyclic As Boolean, ByVal aKeepCycling As Boolean) As String
+        Return CFixture.DefaultDevice.Replace("device='2.5'", "device='2.5' writeable='true'").Replace("<main><entry key='KEEP_CYCLING' value='True'/>", Intervals & _
+            "<table name='Configuration'><entry key='OLD_CYCLIC_REFRESH' value='" & aOldCyclic & "'/></table>" & _
+            "<main><entry key='KEEP_CYCLING' value='" & aKeepCycling & "'/>")
+    End Function
+
+    Private Shared Function Button(ByVal fx As CFixture, ByVal aKey As String) As ToolBar.CToolBarButton
+        Return fx.Control.ToolBar.Buttons(aKey)
+    End Function
+
+    Private Shared Function PV(ByVal fx As CFixture) As CDeviceParameter
+        Return fx.Server.FindParameter("MEAS.PV")
+    End Function
+
+    ''' <summary>The user's click on a tool bar button, or on its drop-down arrow and then a menu item (the bar's own handlers).</summary>
+    Private Shared Sub Click(ByVal fx As CFixture, ByVal aKey As String, Optional ByVal aItem As Integer = -1)
+        Dim bar As System.Windows.Forms.ToolBar = CType(fx.Control.ToolBar.Controls(0), System.Windows.Forms.ToolBar)
+        Dim sysButton As ToolBarButton = bar.Buttons(Button(fx, aKey).Index)
+        Dim handler As String = If(aItem < 0, "ToolBar1_ButtonClick", "ToolBar1_ButtonDropDown")
+        GetType(ToolBar.CToolBar).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(fx.Control.ToolBar, {bar, New ToolBarButtonClickEventArgs(sysButton)})
+        If aItem >= 0 Then Button(fx, aKey).DropDownMenu.MenuItems(aItem).PerformClick()
+    End Sub
+
+    ''' <summary>The user's click on a group in the navigation tree.</summary>
+    Private Shared Sub SelectGroup(ByVal fx As CFixture, ByVal aKey As String)
+        Dim tree As TreeView = CType(fx.Control.NavigationArea.Controls(0), TreeView)
+        tree.SelectedNode = tree.Nodes.Find(aKey, True)(0)
+    End Sub
+
+    Private Shared Function Grid(ByVal aParent As Control) As DataGridView
+        For Each c As Control In aParent.Controls
+            Dim found As DataGridView = If(TryCast(c, DataGridView), Grid(c))
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The grid's value cell of the parameter with this label.</summary>
+    Private Shared Function Cell(ByVal fx As CFixture, ByVal aLabel As String) As DataGridViewCell
+        Return Grid(fx.Control.ApplicationArea).Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells(2).Value.ToString().StartsWith(aLabel)).Cells(3)
+    End Function
+
+    ''' <summary>The user types a value into the grid.</summary>
+    Private Shared Sub Edit(ByVal fx As CFixture, ByVal aLabel As String, ByVal aText As String)
+        Dim c As DataGridViewCell = Cell(fx, aLabel)
+        c.DataGridView.CurrentCell = c
+        c.DataGridView.BeginEdit(True)
+        c.DataGridView.EditingControl.Text = aText
+        c.DataGridView.EndEdit()
+    End Sub
+
+    ''' <summary>Pumps the posted callbacks until aDone holds, for at most aMilliseconds.</summary>
+    Private Shared Function WaitFor(ByVal fx As CFixture, ByVal aDone As Func(Of Boolean), Optional ByVal aMilliseconds As Integer = 3000) As Boolean
+        Dim till As Date = Date.Now.AddMilliseconds(aMilliseconds)
+        Do Until aDone() OrElse Date.Now > till
+            Threading.Thread.Sleep(10)
+            fx.Pump()
+        Loop
+        Return aDone()
+    End Function
+
+    <Theory>
+    <InlineData(0)>
+    <InlineData(1)>
+    <InlineData(2)>
+    Public Sub ReadCopiesTheDeviceValuesAndReleasesTheButtonOnTheDoneCall(ByVal aItem As Integer)
+        Using fx As CFixture = CFixture.Open()
+            fx.Gui.SetCommunication(True)
+            SelectGroup(fx, "MEAS")
+            Click(fx, "ReadParameter", aItem)
+            Assert.True(Button(fx, "ReadParameter").Pushed)
+            Assert.False(Button(fx, "WriteParameter").Enabled)
+            Assert.Equal("1.5", Cell(fx, "Pressure").Value)
+            fx.Pump()
+            Assert.Equal("2.5", Cell(fx, "Pressure").Value)
+            Assert.False(Button(fx, "ReadParameter").Pushed)
+            Assert.True(Button(fx, "WriteParameter").Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WriteCopiesTheEditedValueToTheDevice()
+        Using fx As CFixture = CFixture.Open()
+            fx.Gui.SetCommunication(True)
+            Edit(fx, "Tag", "PT-9")
+            Click(fx, "WriteParameter", 2)
+            Assert.True(Button(fx, "WriteParameter").Pushed)
+            fx.Pump()
+            Assert.Equal("PT-9", fx.Server.FindParameter("ROOT.TAG").DeviceValue)
+            Assert.False(Button(fx, "WriteParameter").Pushed)
+        End Using
+    End Sub
+
+    ''' <summary>Started from the interval menu (50 ms); an edit during the refresh is kept.</summary>
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub CyclicRefreshShowsEachCycleProtectsAnEditAndStops(ByVal aOldCyclic As Boolean)
+        Using fx As CFixture = CFixture.Open(Device(aOldCyclic, False))
+            fx.Gui.SetCommunication(True)
+            SelectGroup(fx, "MEAS")
+            Click(fx, "CyclicRefresh", 0)
+            Assert.True(WaitFor(fx, Function() CStr(Cell(fx, "Pressure").Value) = "2.5"))
+            PV(fx).DeviceValue = "3.5"
+            Assert.True(WaitFor(fx, Function() CStr(Cell(fx, "Pressure").Value) = "3.5"))
+            Edit(fx, "Pressure", "4.5")
+            PV(fx).DeviceValue = "5.5"
+            Assert.False(WaitFor(fx, Function() PV(fx).CacheValue = "5.5", 300))
+            Click(fx, "CyclicRefresh")
+            fx.Pump()
+            Assert.False(Button(fx, "CyclicRefresh").Pushed)
+            Assert.False(PV(fx).ProtectedByEdit)
+            Assert.False(WaitFor(fx, Function() PV(fx).CacheValue = "5.5", 300))
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData(True, True)>
+    <InlineData(True, False)>
+    <InlineData(False, True)>
+    <InlineData(False, False)>
+    Public Sub AGroupChangeRestartsTheRefreshOnlyWithKeepCycling(ByVal aOldCyclic As Boolean, ByVal aKeepCycling As Boolean)
+        Using fx As CFixture = CFixture.Open(Device(aOldCyclic, aKeepCycling))
+            fx.Gui.SetCommunication(True)
+            Click(fx, "CyclicRefresh", 0)
+            fx.Pump()
+            SelectGroup(fx, "MEAS")
+            Assert.Equal(aKeepCycling, WaitFor(fx, Function() CStr(Cell(fx, "Pressure").Value) = "2.5"))
+            Assert.Equal(aKeepCycling, Button(fx, "CyclicRefresh").Pushed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrintWritesTheGroupOut()
+        Using fx As CFixture = CFixture.Open()
+            Click(fx, "PrintParameter", 1)
+            Dim message As String = fx.Server.Environment.Messages.Last()
+            Dim text As String = IO.File.ReadAllText(message.Substring(message.IndexOf("/")))
+            Assert.Contains("Pressure = 1.5 bar", text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub GoingOfflineReleasesTheReadAndStopsTheRefresh()
+        Using fx As CFixture = CFixture.Open(Device(False, False))
+            fx.Gui.SetCommunication(True)
+            Click(fx, "CyclicRefresh", 0)
+            Click(fx, "ReadParameter", 0)
+            fx.Gui.SetCommunication(False)
+            Assert.False(Button(fx, "ReadParameter").Pushed)
+            Assert.False(Button(fx, "CyclicRefresh").Pushed)
+            fx.Pump()
+            PV(fx).DeviceValue = "3.5"
+            Threading.Thread.Sleep(200)
+            fx.Pump()
+            Assert.Equal("2.5", PV(fx).CacheValue)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ClosingDuringATransferAsksAndStaysOpenOnNo()
+        Using fx As CFixture = CFixture.Open()
+            fx.Gui.SetCommunication(True)
+            Click(fx, "ReadParameter", 0)
+            fx.Server.Environment.Answer = DialogResult.No
+            Assert.False(fx.Control.ExitGUIControl())
+            Assert.Equal(fx.Server.GetLanguageText("GuiMsgCancelCommAtClose"), fx.Server.Environment.Messages.Last())
+            Assert.True(Button(fx, "ReadParameter").Pushed)
+            fx.Server.Environment.Answer = DialogResult.Yes
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Going offline releases a read the host still holds: the host refuses a read of the same id
+    ''' and, while busy, a refresh.
+    ''' </summary>
+    <Fact>
+    Public Sub RefusedRequestsLeaveTheButtonsUp()
+        Using fx As CFixture = CFixture.Open(Device(False, False))
+            fx.Gui.SetCommunication(True)
+            Click(fx, "ReadParameter", 0)
+            fx.Gui.SetCommunication(False)
+            fx.Gui.SetCommunication(True)
+            Click(fx, "ReadParameter", 0)
+            Assert.False(Button(fx, "ReadParameter").Pushed)
+            Assert.True(Button(fx, "WriteParameter").Enabled)
+            Click(fx, "CyclicRefresh")
+            Assert.False(Button(fx, "CyclicRefresh").Pushed)
+            Click(fx, "CyclicRefresh", 1)
+            Assert.False(Button(fx, "CyclicRefresh").Pushed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheDoneCallOfARefreshStoppedByClosingFindsTheGuiClosed()
+        Using fx As CFixture = CFixture.Open(Device(False, True))
+            fx.Gui.SetCommunication(True)
+            Click(fx, "CyclicRefresh", 0)
+            Assert.True(fx.Control.ExitGUIControl())
+            fx.Pump()
+            Assert.True(fx.Control.ToolBar.IsDisposed)
+        End Using
+    End Sub
+
+End Class
