@@ -149,8 +149,8 @@ Public Class CommunicationTests
         Using fx As CFixture = CFixture.Open()
             Click(fx, "PrintParameter", 1)
             Dim message As String = fx.Server.Environment.Messages.Last()
-            Dim text As String = IO.File.ReadAllText(message.Substring(message.IndexOf("/")))
-            Assert.Contains("Pressure = 1.5 bar", text)
+            Assert.Contains("Pressure = 1.5 bar", IO.File.ReadAllText(message.Replace("Printed to ", "")))
+            Assert.False(Button(fx, "PrintParameter").Pushed)
         End Using
     End Sub
 

@@ -1222,11 +1222,12 @@ Public Class CToolBar
                     ChangedGUIDropDownButtonClicked(m_CurrDropDownButton, iSelMenuItem)
 
                 ' Print selections arrive here. They toggle the pushed state and send event 6 with
-                ' the chosen menu item.
+                ' the chosen menu item; the print has no done call, so the button is released after it.
                 Case Else
                     ' Either read/write all or node parameters - without use of RaiseCommunicationRequest
                     m_CurrDropDownButton.Pushed = Not m_CurrDropDownButton.Pushed
                     ChangedGUIDropDownButtonClicked(m_CurrDropDownButton, iSelMenuItem)
+                    m_CurrDropDownButton.Pushed = False
             End Select
         End If
     End Sub
