@@ -2904,8 +2904,9 @@ Partial Public Class CGUIControl
         ' Stopping first makes each ReStartCyclicRefresh produce a single restart.
         m_ReStartCyclicRefreshTimer.Stop()
 
-        ' Without KEEP_CYCLING nothing is restarted; the button is released instead.
-        If m_KeepCycling Then
+        ' Without KEEP_CYCLING nothing is restarted; the button is released instead. Nor is a
+        ' refresh the user stopped (or going offline released) meanwhile.
+        If m_KeepCycling AndAlso Me.ToolBar.Buttons(namToolb.ToolBarButtons.CyclicRefresh.ToString).Pushed Then
             Dim nMilliSeconds As Integer
             nMilliSeconds = Me.ToolBar.GetCyclicRefreshInterval()
 

@@ -1,7 +1,6 @@
 Imports System.Reflection
 Imports HostStandIn
 Imports MIDETRA.DTM.GUI.Controls
-Imports MIDETRA.DTM.GUI.Interface.Remoting
 
 ''' <summary>
 ''' Jobs 4, 5, 6, 7, 11 and 19: read, write, cyclic refresh, print, going offline and closing
@@ -217,6 +216,18 @@ Public Class CommunicationTests
             Assert.True(fx.Control.ExitGUIControl())
             fx.Pump()
             Assert.True(fx.Control.ToolBar.IsDisposed)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARefreshStoppedWithinTheRestartDelayStaysStopped()
+        Using fx As CFixture = CFixture.Open(Device(False, True))
+            fx.Gui.SetCommunication(True)
+            Click(fx, "CyclicRefresh", 0)
+            fx.Pump()
+            SelectGroup(fx, "MEAS")
+            Click(fx, "CyclicRefresh")
+            Assert.False(WaitFor(fx, Function() CStr(Cell(fx, "Pressure").Value) = "2.5", 2000))
         End Using
     End Sub
 
