@@ -163,7 +163,7 @@ Public Class CommunicationTests
             fx.Gui.SetProcessProgress("", 50, False)
             fx.Gui.SetCommunication(False)
             Assert.False(Button(fx, "ReadParameter").Pushed)
-            Assert.False(Button(fx, "CyclicRefresh").Pushed)
+            Assert.False(Button(fx, "CyclicRefresh").Pushed Or Button(fx, "CyclicRefresh").Enabled)
             Assert.True(fx.Control.NavigationArea.Enabled)
             Assert.False(fx.Control.StatusBar.Controls(0).Controls(0).Visible)
             fx.Pump()
@@ -175,7 +175,7 @@ Public Class CommunicationTests
     End Sub
 
     <Fact>
-    Public Sub ClosingDuringATransferAsksAndStaysOpenOnNo()
+    Public Sub ClosingDuringATransferAsksAndTheGuiStaysOpenOnNo()
         Using fx As CFixture = CFixture.Open()
             fx.Gui.SetCommunication(True)
             Click(fx, "ReadParameter", 0)
@@ -183,7 +183,10 @@ Public Class CommunicationTests
             Assert.False(fx.Control.ExitGUIControl())
             Assert.Equal(fx.Server.GetLanguageText("GuiMsgCancelCommAtClose"), fx.Server.Environment.Messages.Last())
             Assert.True(Button(fx, "ReadParameter").Pushed)
-            fx.Server.Environment.Answer = DialogResult.Yes
+            fx.Pump()
+            Assert.Equal("2.5", PV(fx).CacheValue)
+            Assert.True(fx.Control.ExitGUIControl())
+            Assert.Equal(1, fx.Server.Environment.Messages.Count)
         End Using
     End Sub
 
