@@ -1222,7 +1222,7 @@ Public Class CToolBar
                     ChangedGUIDropDownButtonClicked(m_CurrDropDownButton, iSelMenuItem)
 
                 ' Print selections arrive here. They toggle the pushed state and send event 6 with
-                ' the chosen menu item; the print has no done call, so the button is released after it.
+                ' the chosen menu item. The print has no done call: the button is released after it.
                 Case Else
                     ' Either read/write all or node parameters - without use of RaiseCommunicationRequest
                     m_CurrDropDownButton.Pushed = Not m_CurrDropDownButton.Pushed
