@@ -1308,6 +1308,8 @@ Partial Public Class CGUIControl
 
         'set after state set by GUIDBModel
         m_ReStartCyclicRefreshTimer.Interval = 1000
+        ' Elapsed must run on the UI thread, where the tool bar and the mirror are used.
+        m_ReStartCyclicRefreshTimer.SynchronizingObject = m_SyncInvoke
         m_ReStartCyclicRefreshTimer.Start()
 
     End Sub
@@ -2902,8 +2904,9 @@ Partial Public Class CGUIControl
         ' Stopping first makes each ReStartCyclicRefresh produce a single restart.
         m_ReStartCyclicRefreshTimer.Stop()
 
-        ' Without KEEP_CYCLING nothing is restarted; the button is released instead.
-        If m_KeepCycling Then
+        ' Without KEEP_CYCLING nothing is restarted; the button is released instead. Nor is a
+        ' refresh the user stopped (or going offline released) meanwhile.
+        If m_KeepCycling AndAlso Me.ToolBar.Buttons(namToolb.ToolBarButtons.CyclicRefresh.ToString).Pushed Then
             Dim nMilliSeconds As Integer
             nMilliSeconds = Me.ToolBar.GetCyclicRefreshInterval()
 

@@ -905,8 +905,9 @@ Public Class CToolBar
         ' Event 5 carries the clicked button's state to the other areas.
         Dim iEventData As New CToolBarEventData(5, aToolBarButton)
 
-        If ChangedGUI(iEventData, Me) = CGUIEventData.eResult.NotChanged Then
+        If ChangedGUI(iEventData, Me) = CGUIEventData.eResult.NotChanged AndAlso aToolBarButton.Pushed Then
             ' No other GUI area could change to an optained state
+            aToolBarButton.Pushed = False
         End If
     End Sub
 
@@ -1018,8 +1019,9 @@ Public Class CToolBar
                     ' Change the picture and toolbar button style for read/write all parameter
 
                     If tempSysToolBarButton.Pushed Then
-                        ' Deactivate dropdown functionality while button is pressed
-                        tempSysToolBarButton.DropDownMenu = Nothing
+                        ' Deactivate dropdown functionality while button is pressed (an empty menu:
+                        ' Mono refuses Nothing)
+                        tempSysToolBarButton.DropDownMenu = New ContextMenu
                     Else
                         ' While pushed, the drop-down is detached, so its arrow cannot open the
                         ' menu again.
@@ -1223,11 +1225,12 @@ Public Class CToolBar
                     ChangedGUIDropDownButtonClicked(m_CurrDropDownButton, iSelMenuItem)
 
                 ' Print selections arrive here. They toggle the pushed state and send event 6 with
-                ' the chosen menu item.
+                ' the chosen menu item. The print has no done call: the button is released after it.
                 Case Else
                     ' Either read/write all or node parameters - without use of RaiseCommunicationRequest
                     m_CurrDropDownButton.Pushed = Not m_CurrDropDownButton.Pushed
                     ChangedGUIDropDownButtonClicked(m_CurrDropDownButton, iSelMenuItem)
+                    m_CurrDropDownButton.Pushed = False
             End Select
         End If
     End Sub
