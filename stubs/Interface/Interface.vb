@@ -218,17 +218,14 @@ Namespace Global.MIDETRA.DTM.GUI.[Interface]
 
         Public Shared ReadOnly Property Item(ByVal aKey As Keys) As String
             Get
+                ' The texts follow the callers: each key is used by one area, for an unknown entry
+                ' or for a known entry with an unusable value.
                 Select Case aKey
-                    Case Keys.DefaultValueUsed, Keys.ConfEntryInvalidAddedDefault
-                        Return "Table {0}: entry {1} is invalid, the default value is used."
-                    Case Keys.UnknownConfig, Keys.UnknownConfigEntry, Keys.UnknownEntry01, Keys.UnknownConf, Keys.InvalidConfigurationEntryName
+                    Case Keys.DefaultValueUsed, Keys.UnknownConfigEntry, Keys.UnknownEntry01, Keys.UnknownConfType, _
+                         Keys.InvalidConfigurationEntryName, Keys.ConfEntryInvalidAddedDefault
                         Return "Table {0}: unknown entry {1}."
-                    Case Keys.InvalidConfigValue, Keys.InvalidConfigurationEntryValue
-                        Return "Table {0}: entry {1} has an invalid value."
-                    Case Keys.UnhandledEntry01, Keys.UnknownConfType
-                        Return "Table {0}: entry {1} is not handled here."
                     Case Else
-                        Return "Table {0}: entry {1} was not found."
+                        Return "Table {0}: entry {1} has an invalid value."
                 End Select
             End Get
         End Property
