@@ -976,7 +976,8 @@ Partial Public Class CApplicationArea
             End Select
 
             If Not _IsNotHandled Then
-                Dim _TableName As String = [Enum].GetName(GetType(TableNames), TableNames.ApplicationArea)
+                ' The entries come from the DeviceCommandContents table (event 15).
+                Dim _TableName As String = [Enum].GetName(GetType(TableNames), TableNames.DeviceCommandContents)
                 ' Unknown keys are reported as Error, and known keys with unusable values as
                 ' Information.
                 If _IsUnknown Then

@@ -240,11 +240,6 @@ Namespace Global.MIDETRA.DTM.GUI.[Interface]
         DeviceCommandContents
         ActionAreaButtons
         StatusBarButtons
-        CONTROL
-        ApplicationArea
-        SKIN
-        BaseTable
-        Tb_Gui_Configuration
     End Enum
 
     Public Enum ToolBarOption
