@@ -52,7 +52,8 @@ Partial Class CActionArea
         Me.cmdClose.Enabled = False
         Me.cmdClose.Location = New System.Drawing.Point(248, 24)
         Me.cmdClose.Name = "cmdClose"
-        Me.cmdClose.Size = New System.Drawing.Size(100, 20)
+        ' 22 pixels high: Mono draws no caption on a lower button.
+        Me.cmdClose.Size = New System.Drawing.Size(100, 22)
         Me.cmdClose.TabIndex = 3
         Me.cmdClose.Text = "Close*"
         '
@@ -61,7 +62,7 @@ Partial Class CActionArea
         Me.cmdOk.Enabled = False
         Me.cmdOk.Location = New System.Drawing.Point(16, 24)
         Me.cmdOk.Name = "cmdOk"
-        Me.cmdOk.Size = New System.Drawing.Size(100, 20)
+        Me.cmdOk.Size = New System.Drawing.Size(100, 22)
         Me.cmdOk.TabIndex = 0
         Me.cmdOk.Text = "Ok*"
         '
@@ -70,7 +71,7 @@ Partial Class CActionArea
         Me.cmdCancel.Enabled = False
         Me.cmdCancel.Location = New System.Drawing.Point(132, 24)
         Me.cmdCancel.Name = "cmdCancel"
-        Me.cmdCancel.Size = New System.Drawing.Size(100, 20)
+        Me.cmdCancel.Size = New System.Drawing.Size(100, 22)
         Me.cmdCancel.TabIndex = 1
         Me.cmdCancel.Text = "Cancel*"
         '
@@ -79,7 +80,7 @@ Partial Class CActionArea
         Me.cmdApply.Enabled = False
         Me.cmdApply.Location = New System.Drawing.Point(248, 24)
         Me.cmdApply.Name = "cmdApply"
-        Me.cmdApply.Size = New System.Drawing.Size(100, 20)
+        Me.cmdApply.Size = New System.Drawing.Size(100, 22)
         Me.cmdApply.TabIndex = 2
         Me.cmdApply.Text = "Apply*"
         '
