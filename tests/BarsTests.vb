@@ -62,28 +62,16 @@ Public Class BarsTests
         aArea.GetType().GetMethod(aHandler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(aArea, New Object() {aSender, If(aArgs, EventArgs.Empty)})
     End Sub
 
-    ''' <summary>A click on a tool bar button (ToolBar1_ButtonClick) or on its arrow (ToolBar1_ButtonDropDown).</summary>
-    Private Shared Sub Press(ByVal aToolBar As CToolBar, ByVal aKey As String, Optional ByVal aHandler As String = "ToolBar1_ButtonClick")
-        Dim bar As System.Windows.Forms.ToolBar = CType(aToolBar.Controls(0), System.Windows.Forms.ToolBar)
-        Raise(aToolBar, aHandler, bar, New ToolBarButtonClickEventArgs(bar.Buttons(aToolBar.Buttons(aKey).Index)))
-    End Sub
-
-    ''' <summary>Chooses item aIndex of a drop-down button's menu, after a click on its arrow.</summary>
-    Private Shared Sub Choose(ByVal aToolBar As CToolBar, ByVal aKey As String, ByVal aIndex As Integer)
-        Press(aToolBar, aKey, "ToolBar1_ButtonDropDown")
-        aToolBar.Buttons(aKey).DropDownMenu.MenuItems(aIndex).PerformClick()
-    End Sub
-
     <Fact>
     Public Sub ShowIdentAreaHidesAndShowsTheAreaAndItsBorder()
         Using fx As CFixture = CFixture.Open(Device("<table name='Configuration'><entry key='HOR_AREA_SPACE' value='6'/></table>"))
             Dim button As CToolBarButton = fx.Control.ToolBar.Buttons("ShowIdentArea")
             Assert.True(button.Pushed)
-            Press(fx.Control.ToolBar, "ShowIdentArea")
+            fx.ClickToolBar("ShowIdentArea")
             Assert.False(fx.Control.IdentificationArea.Visible)
             Assert.False(fx.Control.IdentificationAreaBottomBorder.Visible)
             Assert.False(button.Pushed)
-            Press(fx.Control.ToolBar, "ShowIdentArea")
+            fx.ClickToolBar("ShowIdentArea")
             Assert.True(fx.Control.IdentificationArea.Visible)
             Assert.True(fx.Control.IdentificationAreaBottomBorder.Visible)
             Assert.True(button.Pushed)
@@ -97,7 +85,7 @@ Public Class BarsTests
         Using fx As CFixture = CFixture.Open(Device(aIdent:="deviceUrl='" & Script("bars_link.sh") & "' companyUrl='bars_none.txt'"))
             Assert.Equal(40, fx.Control.IdentificationArea.DeviceImage.Image.Width)
             Assert.True(fx.Control.ToolBar.Buttons("OpenHelp").Enabled)
-            Choose(fx.Control.ToolBar, "OpenHelp", 0)
+            fx.ClickToolBar("OpenHelp", 0)
             Assert.Equal("bars_help.sh", Opened().Trim())
             File.Delete(s_Marker)
             Raise(fx.Control.IdentificationArea, "pictDevice_Click")
@@ -115,7 +103,7 @@ Public Class BarsTests
         Script("bars_help.sh")
         Using fx As CFixture = CFixture.Open(Device("<dictionary key='GuiMsgPrivateDialogNotYetEnable' value='Not yet'/>", _
                                                     "deviceUrl='" & Script("bars_link.sh") & "' privateDialogs='false'"))
-            Choose(fx.Control.ToolBar, "OpenHelp", 0)
+            fx.ClickToolBar("OpenHelp", 0)
             Raise(fx.Control.IdentificationArea, "pictDevice_Click")
             Assert.Equal(New String() {"Not yet", "Not yet"}, fx.Server.Environment.Messages.ToArray())
             Threading.Thread.Sleep(300)
@@ -152,7 +140,7 @@ Public Class BarsTests
             Dim info As IdentificationArea.CIdentAreaInformation = fx.Control.IdentificationArea.DeviceInformation
             Assert.Equal("Device", info.Line1.Label)
             fx.Gui.SetCommunication(True)
-            Press(fx.Control.ToolBar, "CyclicRefresh")
+            fx.ClickToolBar("CyclicRefresh")
             fx.Server.Language = 1031
             Assert.True(fx.Gui.SetLanguage(1031))
             Assert.Equal("Gerät", info.Line1.Label)
@@ -254,7 +242,7 @@ Public Class BarsTests
             Assert.Equal("Pressure (P)", info.Line3.Label)
             Assert.Equal("2.5 [bar]", info.Line3.Text)
             fx.Gui.SetCommunication(True)
-            Choose(fx.Control.ToolBar, "ReadParameter", 0)
+            fx.ClickToolBar("ReadParameter", 0)
             fx.Pump()
             Assert.Equal("3.5 [bar]", info.Line3.Text)
             Assert.Equal(Color.Red, text.ForeColor)

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports HostStandIn
 Imports MIDETRA.DTM.GUI.Controls
 
@@ -25,37 +24,9 @@ Public Class CommunicationTests
         Return fx.Server.FindParameter("MEAS.PV")
     End Function
 
-    ''' <summary>The user's click on a tool bar button, or on its drop-down arrow and then a menu item (the bar's own handlers).</summary>
-    Private Shared Sub Click(ByVal fx As CFixture, ByVal aKey As String, Optional ByVal aItem As Integer = -1)
-        Dim bar As System.Windows.Forms.ToolBar = CType(fx.Control.ToolBar.Controls(0), System.Windows.Forms.ToolBar)
-        Dim sysButton As ToolBarButton = bar.Buttons(Button(fx, aKey).Index)
-        Dim handler As String = If(aItem < 0, "ToolBar1_ButtonClick", "ToolBar1_ButtonDropDown")
-        GetType(ToolBar.CToolBar).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(fx.Control.ToolBar, {bar, New ToolBarButtonClickEventArgs(sysButton)})
-        If aItem >= 0 Then Button(fx, aKey).DropDownMenu.MenuItems(aItem).PerformClick()
-    End Sub
-
-    ''' <summary>The user's click on a group in the navigation tree.</summary>
-    Private Shared Sub SelectGroup(ByVal fx As CFixture, ByVal aKey As String)
-        Dim tree As TreeView = CType(fx.Control.NavigationArea.Controls(0), TreeView)
-        tree.SelectedNode = tree.Nodes.Find(aKey, True)(0)
-    End Sub
-
-    Private Shared Function Grid(ByVal aParent As Control) As DataGridView
-        For Each c As Control In aParent.Controls
-            Dim found As DataGridView = If(TryCast(c, DataGridView), Grid(c))
-            If found IsNot Nothing Then Return found
-        Next
-        Return Nothing
-    End Function
-
-    ''' <summary>The grid's value cell of the parameter with this label.</summary>
-    Private Shared Function Cell(ByVal fx As CFixture, ByVal aLabel As String) As DataGridViewCell
-        Return Grid(fx.Control.ApplicationArea).Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells(2).Value.ToString().StartsWith(aLabel)).Cells(3)
-    End Function
-
     ''' <summary>The user types a value into the grid.</summary>
     Private Shared Sub Edit(ByVal fx As CFixture, ByVal aLabel As String, ByVal aText As String)
-        Dim c As DataGridViewCell = Cell(fx, aLabel)
+        Dim c As DataGridViewCell = fx.Cell(aLabel)
         c.DataGridView.CurrentCell = c
         c.DataGridView.BeginEdit(True)
         c.DataGridView.EditingControl.Text = aText
@@ -79,13 +50,13 @@ Public Class CommunicationTests
     Public Sub ReadCopiesTheDeviceValuesAndReleasesTheButtonOnTheDoneCall(ByVal aItem As Integer)
         Using fx As CFixture = CFixture.Open()
             fx.Gui.SetCommunication(True)
-            SelectGroup(fx, "MEAS")
-            Click(fx, "ReadParameter", aItem)
+            fx.SelectGroup("MEAS")
+            fx.ClickToolBar("ReadParameter", aItem)
             Assert.True(Button(fx, "ReadParameter").Pushed)
             Assert.False(Button(fx, "WriteParameter").Enabled)
-            Assert.Equal("1.5", Cell(fx, "Pressure").Value)
+            Assert.Equal("1.5", fx.Cell("Pressure").Value)
             fx.Pump()
-            Assert.Equal("2.5", Cell(fx, "Pressure").Value)
+            Assert.Equal("2.5", fx.Cell("Pressure").Value)
             Assert.False(Button(fx, "ReadParameter").Pushed)
             Assert.True(Button(fx, "WriteParameter").Enabled)
         End Using
@@ -96,7 +67,7 @@ Public Class CommunicationTests
         Using fx As CFixture = CFixture.Open()
             fx.Gui.SetCommunication(True)
             Edit(fx, "Tag", "PT-9")
-            Click(fx, "WriteParameter", 2)
+            fx.ClickToolBar("WriteParameter", 2)
             Assert.True(Button(fx, "WriteParameter").Pushed)
             fx.Pump()
             Assert.Equal("PT-9", fx.Server.FindParameter("ROOT.TAG").DeviceValue)
@@ -111,15 +82,15 @@ Public Class CommunicationTests
     Public Sub CyclicRefreshShowsEachCycleProtectsAnEditAndStops(ByVal aOldCyclic As Boolean)
         Using fx As CFixture = CFixture.Open(Device(aOldCyclic, False))
             fx.Gui.SetCommunication(True)
-            SelectGroup(fx, "MEAS")
-            Click(fx, "CyclicRefresh", 0)
-            Assert.True(WaitFor(fx, Function() CStr(Cell(fx, "Pressure").Value) = "2.5"))
+            fx.SelectGroup("MEAS")
+            fx.ClickToolBar("CyclicRefresh", 0)
+            Assert.True(WaitFor(fx, Function() CStr(fx.Cell("Pressure").Value) = "2.5"))
             PV(fx).DeviceValue = "3.5"
-            Assert.True(WaitFor(fx, Function() CStr(Cell(fx, "Pressure").Value) = "3.5"))
+            Assert.True(WaitFor(fx, Function() CStr(fx.Cell("Pressure").Value) = "3.5"))
             Edit(fx, "Pressure", "4.5")
             PV(fx).DeviceValue = "5.5"
             Assert.False(WaitFor(fx, Function() PV(fx).CacheValue = "5.5", 300))
-            Click(fx, "CyclicRefresh")
+            fx.ClickToolBar("CyclicRefresh")
             fx.Pump()
             Assert.False(Button(fx, "CyclicRefresh").Pushed)
             Assert.False(PV(fx).ProtectedByEdit)
@@ -135,10 +106,10 @@ Public Class CommunicationTests
     Public Sub AGroupChangeRestartsTheRefreshOnlyWithKeepCycling(ByVal aOldCyclic As Boolean, ByVal aKeepCycling As Boolean)
         Using fx As CFixture = CFixture.Open(Device(aOldCyclic, aKeepCycling))
             fx.Gui.SetCommunication(True)
-            Click(fx, "CyclicRefresh", 0)
+            fx.ClickToolBar("CyclicRefresh", 0)
             fx.Pump()
-            SelectGroup(fx, "MEAS")
-            Assert.Equal(aKeepCycling, WaitFor(fx, Function() CStr(Cell(fx, "Pressure").Value) = "2.5"))
+            fx.SelectGroup("MEAS")
+            Assert.Equal(aKeepCycling, WaitFor(fx, Function() CStr(fx.Cell("Pressure").Value) = "2.5"))
             Assert.Equal(aKeepCycling, Button(fx, "CyclicRefresh").Pushed)
         End Using
     End Sub
@@ -146,7 +117,7 @@ Public Class CommunicationTests
     <Fact>
     Public Sub PrintWritesTheGroupOut()
         Using fx As CFixture = CFixture.Open()
-            Click(fx, "PrintParameter", 1)
+            fx.ClickToolBar("PrintParameter", 1)
             Dim message As String = fx.Server.Environment.Messages.Last()
             Assert.Contains("Pressure = 1.5 bar", IO.File.ReadAllText(message.Replace("Printed to ", "")))
             Assert.False(Button(fx, "PrintParameter").Pushed)
@@ -157,9 +128,9 @@ Public Class CommunicationTests
     Public Sub GoingOfflineReleasesTheReadAndStopsTheRefresh()
         Using fx As CFixture = CFixture.Open(Device(False, False))
             fx.Gui.SetCommunication(True)
-            SelectGroup(fx, "MEAS")
-            Click(fx, "CyclicRefresh", 0)
-            Click(fx, "ReadParameter", 0)
+            fx.SelectGroup("MEAS")
+            fx.ClickToolBar("CyclicRefresh", 0)
+            fx.ClickToolBar("ReadParameter", 0)
             fx.Gui.SetProcessProgress("", 50, False)
             fx.Gui.SetCommunication(False)
             Assert.False(Button(fx, "ReadParameter").Pushed)
@@ -178,7 +149,7 @@ Public Class CommunicationTests
     Public Sub ClosingDuringATransferAsksAndTheGuiStaysOpenOnNo()
         Using fx As CFixture = CFixture.Open()
             fx.Gui.SetCommunication(True)
-            Click(fx, "ReadParameter", 0)
+            fx.ClickToolBar("ReadParameter", 0)
             fx.Server.Environment.Answer = DialogResult.No
             Assert.False(fx.Control.ExitGUIControl())
             Assert.Equal(fx.Server.GetLanguageText("GuiMsgCancelCommAtClose"), fx.Server.Environment.Messages.Last())
@@ -198,15 +169,15 @@ Public Class CommunicationTests
     Public Sub RefusedRequestsLeaveTheButtonsUp()
         Using fx As CFixture = CFixture.Open(Device(False, False))
             fx.Gui.SetCommunication(True)
-            Click(fx, "ReadParameter", 0)
+            fx.ClickToolBar("ReadParameter", 0)
             fx.Gui.SetCommunication(False)
             fx.Gui.SetCommunication(True)
-            Click(fx, "ReadParameter", 0)
+            fx.ClickToolBar("ReadParameter", 0)
             Assert.False(Button(fx, "ReadParameter").Pushed)
             Assert.True(Button(fx, "WriteParameter").Enabled)
-            Click(fx, "CyclicRefresh")
+            fx.ClickToolBar("CyclicRefresh")
             Assert.False(Button(fx, "CyclicRefresh").Pushed)
-            Click(fx, "CyclicRefresh", 1)
+            fx.ClickToolBar("CyclicRefresh", 1)
             Assert.False(Button(fx, "CyclicRefresh").Pushed)
         End Using
     End Sub
@@ -215,7 +186,7 @@ Public Class CommunicationTests
     Public Sub TheDoneCallOfARefreshStoppedByClosingFindsTheGuiClosed()
         Using fx As CFixture = CFixture.Open(Device(False, True))
             fx.Gui.SetCommunication(True)
-            Click(fx, "CyclicRefresh", 0)
+            fx.ClickToolBar("CyclicRefresh", 0)
             Assert.True(fx.Control.ExitGUIControl())
             fx.Pump()
             Assert.True(fx.Control.ToolBar.IsDisposed)
@@ -226,11 +197,11 @@ Public Class CommunicationTests
     Public Sub ARefreshStoppedWithinTheRestartDelayStaysStopped()
         Using fx As CFixture = CFixture.Open(Device(False, True))
             fx.Gui.SetCommunication(True)
-            Click(fx, "CyclicRefresh", 0)
+            fx.ClickToolBar("CyclicRefresh", 0)
             fx.Pump()
-            SelectGroup(fx, "MEAS")
-            Click(fx, "CyclicRefresh")
-            Assert.False(WaitFor(fx, Function() CStr(Cell(fx, "Pressure").Value) = "2.5", 2000))
+            fx.SelectGroup("MEAS")
+            fx.ClickToolBar("CyclicRefresh")
+            Assert.False(WaitFor(fx, Function() CStr(fx.Cell("Pressure").Value) = "2.5", 2000))
         End Using
     End Sub
 

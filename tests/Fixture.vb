@@ -81,6 +81,44 @@ Public Class CFixture
         Next
     End Sub
 
+    ''' <summary>The first control of type T inside aParent, at any depth.</summary>
+    Public Shared Function Find(Of T As Control)(ByVal aParent As Control) As T
+        For Each c As Control In aParent.Controls
+            Dim found As T = If(TryCast(c, T), Find(Of T)(c))
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The navigation tree.</summary>
+    Public ReadOnly Property Tree() As TreeView
+        Get
+            Return Find(Of TreeView)(Control.NavigationArea)
+        End Get
+    End Property
+
+    ''' <summary>The user clicks the group with this key in the navigation tree.</summary>
+    Public Sub SelectGroup(ByVal aKey As String)
+        Tree.SelectedNode = Tree.Nodes.Find(aKey, True)(0)
+    End Sub
+
+    ''' <summary>The parameter grid's value cell of the parameter with this label.</summary>
+    Public Function Cell(ByVal aLabel As String) As DataGridViewCell
+        Return Find(Of DataGridView)(Control.ApplicationArea).Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells(2).Value.ToString().StartsWith(aLabel)).Cells(3)
+    End Function
+
+    ''' <summary>
+    ''' The user's click on a tool bar button, or on its drop-down arrow and then menu item aItem
+    ''' (through the tool bar's own handlers; a shown menu would block).
+    ''' </summary>
+    Public Sub ClickToolBar(ByVal aKey As String, Optional ByVal aItem As Integer = -1)
+        Dim bar As System.Windows.Forms.ToolBar = Find(Of System.Windows.Forms.ToolBar)(Control.ToolBar)
+        Dim handler As String = If(aItem < 0, "ToolBar1_ButtonClick", "ToolBar1_ButtonDropDown")
+        Dim args As New ToolBarButtonClickEventArgs(bar.Buttons(Control.ToolBar.Buttons(aKey).Index))
+        GetType(ToolBar.CToolBar).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Control.ToolBar, {bar, args})
+        If aItem >= 0 Then Control.ToolBar.Buttons(aKey).DropDownMenu.MenuItems(aItem).PerformClick()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             Control.AllowFinalPrepareToRelease()

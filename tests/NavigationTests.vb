@@ -4,18 +4,14 @@ Imports MIDETRA.DTM.GUI.Controls.NavigationArea
 ''' <summary>Jobs 2 and 9: select a group in the navigation tree; hide and show the tree.</summary>
 Public Class NavigationTests
 
-    Private Shared Function Tree(ByVal fx As CFixture) As TreeView
-        Return CType(fx.Control.NavigationArea.Controls(0), TreeView)
-    End Function
-
     <Fact>
     Public Sub InitSelectsTheRootAndAClickedGroupReachesTheOtherAreas()
         Using fx As CFixture = CFixture.Open()
             Assert.True(fx.InitResult)
-            Dim root As TreeNode = Tree(fx).Nodes(0)
-            Assert.Same(root, Tree(fx).SelectedNode)
+            Dim root As TreeNode = fx.Tree.Nodes(0)
+            Assert.Same(root, fx.Tree.SelectedNode)
             Assert.Equal("Device|Measurement|Setup", root.Text & "|" & root.Nodes(0).Text & "|" & root.Nodes(1).Text)
-            Tree(fx).SelectedNode = root.Nodes(0)
+            fx.Tree.SelectedNode = root.Nodes(0)
             fx.Pump()
             ' The recording starts only after every area took event 13.
             Assert.EndsWith(".MEAS", fx.Control.GetGuiNodeId())
@@ -26,10 +22,10 @@ Public Class NavigationTests
     <Fact>
     Public Sub ASelectionIsRefusedWhileTheShownGroupHasPendingEdits()
         Using fx As CFixture = CFixture.Open(CFixture.DefaultDevice.Replace("value='PT-4711'", "value='PT-4711' state='InvalidModified'"))
-            Dim root As TreeNode = Tree(fx).Nodes(0)
-            Tree(fx).SelectedNode = root.Nodes(1)
+            Dim root As TreeNode = fx.Tree.Nodes(0)
+            fx.Tree.SelectedNode = root.Nodes(1)
             fx.Pump()
-            Assert.Same(root, Tree(fx).SelectedNode)
+            Assert.Same(root, fx.Tree.SelectedNode)
             Assert.EndsWith(".ROOT", fx.Control.GetGuiNodeId())
             ' Event 14 after the selection redrew the root with the state of its parameters.
             Assert.Equal(CInt(TreeNodeStates.ExpandedInvalidModified), root.ImageIndex)
@@ -42,20 +38,13 @@ Public Class NavigationTests
             Dim button As ToolBar.CToolBarButton = fx.Control.ToolBar.Buttons(ToolBar.ToolBarButtons.ShowNavigationArea.ToString)
             Assert.True(button.Pushed)
             For Each shown As Boolean In New Boolean() {False, True}
-                ClickToolBarButton(fx, button)
+                fx.ClickToolBar(button.Key)
+                fx.Pump()
                 Assert.Equal(shown, fx.Control.NavigationArea.Visible)
                 Assert.Equal(shown, fx.Control.Splitter.Visible)
                 Assert.Equal(shown, button.Pushed)
             Next
         End Using
-    End Sub
-
-    ''' <summary>A click on the tool bar's button as the user makes it.</summary>
-    Private Shared Sub ClickToolBarButton(ByVal fx As CFixture, ByVal aButton As ToolBar.CToolBarButton)
-        Dim bar As System.Windows.Forms.ToolBar = fx.Control.ToolBar.Controls.OfType(Of System.Windows.Forms.ToolBar)().First()
-        Dim args As New ToolBarButtonClickEventArgs(bar.Buttons(aButton.Index))
-        GetType(System.Windows.Forms.ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(bar, New Object() {args})
-        fx.Pump()
     End Sub
 
 End Class
