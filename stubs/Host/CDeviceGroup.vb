@@ -13,7 +13,6 @@ Namespace Global.HostStandIn
 #Region "Fields"
         Private m_Key As String
         Private m_Label As String
-        Private m_Parent As CDeviceGroup
         Private m_DirectMode As Boolean
         Private m_Children As New ArrayList
         Private m_Parameters As New ArrayList
@@ -24,18 +23,11 @@ Namespace Global.HostStandIn
         Public Sub New(ByVal aKey As String, ByVal aLabel As String, ByVal aParent As CDeviceGroup, ByVal aDirectMode As Boolean)
             m_Key = aKey
             m_Label = aLabel
-            m_Parent = aParent
             m_DirectMode = aDirectMode
             If aParent IsNot Nothing Then aParent.m_Children.Add(Me)
         End Sub
 
 #Region "Stand-in data"
-        Public ReadOnly Property Parent() As CDeviceGroup
-            Get
-                Return m_Parent
-            End Get
-        End Property
-
         ''' <summary>The group's own parameters (CDeviceParameter), in file order.</summary>
         Public ReadOnly Property Parameters() As ArrayList
             Get

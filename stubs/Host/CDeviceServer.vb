@@ -240,9 +240,8 @@ Namespace Global.HostStandIn
             Return Text("text", aKey)
         End Function
 
-        ''' <summary>The texts of the keys, in their order (all texts for Nothing).</summary>
+        ''' <summary>The texts of the keys, in their order.</summary>
         Public Function GetDictionaryTexts(ByVal aDictionary As String, ByVal aKeys() As String) As String() Implements IGUIDataServer.GetDictionaryTexts
-            If aKeys Is Nothing Then aKeys = (From element In m_Texts Where element.Name = "dictionary" Select Attr(element, "key")).Distinct().ToArray()
             Dim texts(aKeys.Length - 1) As String
             For i As Integer = 0 To aKeys.Length - 1
                 texts(i) = Text("dictionary", aKeys(i))
