@@ -27,8 +27,8 @@ Public Class BarsTests
         Return "<device userLevel='" & aLevel & "'><identification line1='PT-100' line2='PT-4711' deviceImage='bars.png' companyImage='bars.png' " & aIdent & "/>" & _
             "<group key='ROOT' label='Device' " & aRoot & "><parameter name='TAG' label='Tag' value='PT'/>" & _
             "<group key='SETUP' label='Setup'><parameter name='RANGE' label='Range' type='Double' value='10' writeable='true' level='2'/></group>" & _
-            "<group key='_MAIN' label='Main'><parameter name='ADDITIONAL_INFO_LINE' label='Pressure' short='P' unit='bar' type='Double' value='2.5' device='3.5' source='CONFIGURATION'/></group>" & _
-            "</group>" & aExtra & "<help name='Manual' file='bars_help.sh'/></device>"
+            "</group><group key='_MAIN' label='Main'><parameter name='ADDITIONAL_INFO_LINE' label='Pressure' short='P' unit='bar' type='Double' value='2.5' device='3.5' source='CONFIGURATION'/></group>" & _
+            aExtra & "<help name='Manual' file='bars_help.sh'/></device>"
     End Function
 
     ''' <summary>An executable script in the temp folder that notes its own name when it is opened.</summary>

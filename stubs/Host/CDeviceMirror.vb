@@ -127,8 +127,12 @@ Namespace Global.HostStandIn
             Return m_Server.FindGroup(aGroupKey)
         End Function
 
-        ''' <summary>The device has one function: every id gives the root group.</summary>
+        ''' <summary>
+        ''' Nothing gives the data-set root (every top-level group); the device has one function,
+        ''' so every function id gives the navigation root.
+        ''' </summary>
         Public Function GetRootGroupOfFunction(ByVal aFunctionId As String) As IGUINavigationNode Implements IGUIMirror.GetRootGroupOfFunction
+            If aFunctionId Is Nothing Then Return m_Server.FindGroup("")
             Return m_Server.Root
         End Function
 

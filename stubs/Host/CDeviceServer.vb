@@ -53,11 +53,13 @@ Namespace Global.HostStandIn
             server.m_Mirror = New CDeviceMirror(server)
             server.m_Mirror.Level = Integer.Parse(Attr(device, "userLevel", "0"))
             Dim actions As New List(Of XElement)
-            ' The first top-level group is the navigation root; further ones (e.g. _MAIN) are
-            ' reached by key only.
-            server.m_Root = server.ReadGroup(device.Element("group"), Nothing, actions)
+            ' The data-set root (key "") holds every top-level group. The first is the navigation
+            ' root; further ones (e.g. _MAIN) are reached by key only.
+            Dim dataSet As New CDeviceGroup("", "", Nothing, False)
+            server.m_Groups("") = dataSet
+            server.m_Root = server.ReadGroup(device.Element("group"), dataSet, actions)
             For Each element As XElement In device.Elements("group").Skip(1)
-                server.ReadGroup(element, Nothing, actions)
+                server.ReadGroup(element, dataSet, actions)
             Next
             For Each element As XElement In actions
                 server.ResolveAction(element)
