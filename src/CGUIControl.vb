@@ -2901,6 +2901,8 @@ Partial Public Class CGUIControl
     '0.9.8 b-no.004 changed handling of cyclic refresh/write parameter after navigation selection event and user level change
     Private Sub m_ReStartCyclicRefreshTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles m_ReStartCyclicRefreshTimer.Elapsed
 
+        ' A restart posted to the UI thread before the control was closed finds the timer released.
+        If m_ReStartCyclicRefreshTimer Is Nothing Then Exit Sub
         ' Stopping first makes each ReStartCyclicRefresh produce a single restart.
         m_ReStartCyclicRefreshTimer.Stop()
 

@@ -150,6 +150,12 @@ Public Class BarsTests
             ' The third line still shows the additional information.
             Assert.Equal("Pressure (P)", info.Line3.Label)
             Assert.Equal("2.5 [bar]", info.Line3.Text)
+            ' A host without a dictionary leaves the texts as they are, also when the refresh stops.
+            fx.Server.HasDictionary = False
+            Assert.True(fx.Gui.SetLanguage(1033))
+            fx.ClickToolBar("CyclicRefresh")
+            Assert.False(fx.Control.ToolBar.Buttons("CyclicRefresh").Pushed)
+            Assert.Equal("Lesen", fx.Control.ToolBar.Buttons("ReadParameter").ToolTipText)
         End Using
     End Sub
 

@@ -114,13 +114,18 @@ Public Class CommunicationTests
         End Using
     End Sub
 
+    ''' <summary>Buttons are found by key past one whose key was cleared; a cleared menu leaves the button.</summary>
     <Fact>
     Public Sub PrintWritesTheGroupOut()
         Using fx As CFixture = CFixture.Open()
+            Button(fx, "Separator3").Key = Nothing
             fx.ClickToolBar("PrintParameter", 1)
             Dim message As String = fx.Server.Environment.Messages.Last()
             Assert.Contains("Pressure = 1.5 bar", IO.File.ReadAllText(message.Replace("Printed to ", "")))
             Assert.False(Button(fx, "PrintParameter").Pushed)
+            Dim menu As ContextMenu = Button(fx, "PrintParameter").DropDownMenu
+            Button(fx, "PrintParameter").DropDownMenu = Nothing
+            Assert.NotSame(menu, CFixture.Find(Of System.Windows.Forms.ToolBar)(fx.Control.ToolBar).Buttons(Button(fx, "PrintParameter").Index).DropDownMenu)
         End Using
     End Sub
 

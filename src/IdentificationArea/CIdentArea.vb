@@ -501,8 +501,8 @@ Partial Public Class CIdentArea
                 UpdateAdditionalInfoLine()
 
                 ' Stored after the lookups; from here on OpenDocument applies the private-dialog
-                ' check.
-                m_Environment = IdentEvent.GUIDataServer.Mirror.Environment
+                ' check. An event without a data server keeps the previous environment.
+                If Not IdentEvent.GUIDataServer Is Nothing Then m_Environment = IdentEvent.GUIDataServer.Mirror.Environment
 
             Case CGUIEventData.eGUIEventId.eGUI_EV_R_ToolBarButtonChanged
                 Dim toolBarData As Controls.ToolBar.CToolBarEventData = CType(aEventData, Controls.ToolBar.CToolBarEventData)

@@ -12,7 +12,7 @@ Namespace IdentificationArea
 
 #Region "Common properties of line"
 
-        Private m_Width As Integer
+        Private m_Width As Integer = 100
         <DefaultValue(100)> _
         Public Property Width() As Integer
             Get

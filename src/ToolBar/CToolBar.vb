@@ -1009,8 +1009,8 @@ Public Class CToolBar
                         tempLabelKey = tempLabelKey & "Stop"
                     End If
                     ' The tooltip switches between the start and stop text, and the interval
-                    ' suffix is added again below.
-                    aButton.ToolTipText = Me.m_DictLangTexts(Array.IndexOf(Me.m_DictKeys, ToolBarBtnDictKey(tempLabelKey)))
+                    ' suffix is added again below. Without texts the tooltip is kept.
+                    If Me.m_DictLangTexts IsNot Nothing Then aButton.ToolTipText = Me.m_DictLangTexts(Array.IndexOf(Me.m_DictKeys, ToolBarBtnDictKey(tempLabelKey)))
 
                     ' Add the cyclic refresh time interval to tooltip and set default
                     Me.UpdateCyclicRefreshTimeToToolTip()
@@ -1039,7 +1039,8 @@ Public Class CToolBar
                 SetToolBarButtonIcon(aButton, Me.ToolBar1, Me.ToolBar1.Buttons.Item(aButton.Index))
                 Me.ToolBar1.Invalidate(True)
             Case CToolBarButton.ButtonChangedEvents.DropDownMenuChanged
-                tempSysToolBarButton.DropDownMenu = aButton.DropDownMenu
+                ' A cleared menu becomes an empty one (Mono refuses Nothing).
+                tempSysToolBarButton.DropDownMenu = If(aButton.DropDownMenu, New ContextMenu)
         End Select
     End Sub
 

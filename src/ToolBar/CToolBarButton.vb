@@ -157,13 +157,14 @@ Namespace ToolBar
                 Return m_DropDownMenu
             End Get
             Set(ByVal Value As System.Windows.Forms.ContextMenu)
-                ' Clearing disposes the previous menu and raises no DropDownMenuChanged, so
-                ' listeners keep the old menu reference.
+                ' Clearing disposes the previous menu and raises DropDownMenuChanged, so listeners
+                ' let go of it.
                 If Value Is Nothing Then
                     If m_DropDownMenu IsNot Nothing Then
                         m_DropDownMenu.Dispose()
+                        m_DropDownMenu = Nothing
+                        m_toolbarButtons.ChangeButton(Me, ButtonChangedEvents.DropDownMenuChanged)
                     End If
-                    m_DropDownMenu = Nothing
                 ElseIf Not Value.Equals(m_DropDownMenu) Then
                     m_DropDownMenu = Value
                     m_toolbarButtons.ChangeButton(Me, ButtonChangedEvents.DropDownMenuChanged)

@@ -31,8 +31,8 @@ Namespace ToolBar
             Get
                 For Each button As CToolBarButton In Me.List
                     ' String.Equals is an ordinal, case-sensitive match, and the first button with
-                    ' that key wins.
-                    If button.Key.Equals(aKey) Then
+                    ' that key wins. A key cleared to Nothing matches only Nothing.
+                    If String.Equals(button.Key, aKey) Then
                         m_curItem = button
                         Return m_curItem
                     End If

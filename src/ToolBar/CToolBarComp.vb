@@ -22,7 +22,9 @@ Namespace ToolBar
             If Not m_IsWinXpOrGreater Then
                 Select Case m.Msg
                     Case WM_PAINT
-                        ' Fills the client area with BackColor before the base paints the buttons.
+                        ' Fills the client area with BackColor before the base paints the buttons;
+                        ' all of it is marked invalid first, so the base repaints all of it.
+                        Me.Invalidate()
                         Dim g = Graphics.FromHwnd(Me.Handle)
                         g.Clear(Me.BackColor)
                         g.Flush()

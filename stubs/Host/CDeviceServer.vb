@@ -28,6 +28,8 @@ Namespace Global.HostStandIn
         Public Property Control As IGUIControl
         ''' <summary>The language id whose texts are given (entries without a language fit any).</summary>
         Public Property Language As Integer
+        ''' <summary>False stands for a host without a dictionary: GetDictionaryTexts then gives Nothing.</summary>
+        Public Property HasDictionary As Boolean = True
 
 #Region "Loading"
         ''' <summary>Loads a device description file; throws when it is missing or unreadable.</summary>
@@ -244,6 +246,7 @@ Namespace Global.HostStandIn
 
         ''' <summary>The texts of the keys, in their order.</summary>
         Public Function GetDictionaryTexts(ByVal aDictionary As String, ByVal aKeys() As String) As String() Implements IGUIDataServer.GetDictionaryTexts
+            If Not HasDictionary Then Return Nothing
             Dim texts(aKeys.Length - 1) As String
             For i As Integer = 0 To aKeys.Length - 1
                 texts(i) = Text("dictionary", aKeys(i))
