@@ -135,6 +135,7 @@ Public Class CCommonGUIColleague
         Dim ev As New CGUIControlEventData(47)
 
         Dim ret As CGUIEventData.eResult = ChangedGUI(ev, Me)
+        Return ret = CGUIEventData.eResult.HANDLED
     End Function
 
     Private ReadOnly Property InvokeId() As String Implements IGUIObserver.InvokeId

@@ -111,7 +111,7 @@ Public Class CActionArea
         Else
             Me.cmdOk.NotifyDefault(False)
             Me.cmdCancel.NotifyDefault(Me.cmdCancel.Visible)
-            Me.cmdClose.NotifyDefault(Me.cmdCancel.Visible)
+            Me.cmdClose.NotifyDefault(Me.cmdClose.Visible)
         End If
     End Sub
 

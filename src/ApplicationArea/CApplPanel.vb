@@ -133,9 +133,8 @@ Public Class CApplPanel
 
 #Region " Forwarding to contained Parameter Grids "
     ''' <summary>
-    ''' Returns True when nothing is hosted and False when closing fails. Disposing the hosted
-    ''' control raises its Disposed event, which disposes this panel and sets m_MessageLabel to
-    ''' Nothing before the label check runs.
+    ''' Returns True when nothing is hosted and False when closing fails. A control that throws is
+    ''' disposed and let go, and the panel stays to show the message in its place.
     ''' </summary>
     Public Function Close() As Boolean
         If Not m_ContainedIExternGUIControl Is Nothing Then
@@ -144,9 +143,12 @@ Public Class CApplPanel
             Catch lException As Exception
                 If Not m_ContainedControl Is Nothing Then
                     If Not m_ContainedControl.IsDisposed Then
+                        m_Disposing = True
                         m_ContainedControl.Dispose()
+                        m_Disposing = False
                     End If
                 End If
+                m_ContainedIExternGUIControl = Nothing
                 If Not m_MessageLabel Is Nothing Then
                     m_MessageLabel.ShowErrorMessage(lException.Message)
                 End If
@@ -159,9 +161,12 @@ Public Class CApplPanel
             Catch lException As Exception
                 If Not m_ContainedControl Is Nothing Then
                     If Not m_ContainedControl.IsDisposed Then
+                        m_Disposing = True
                         m_ContainedControl.Dispose()
+                        m_Disposing = False
                     End If
                 End If
+                m_ContainedParameterGrid = Nothing
                 If Not m_MessageLabel Is Nothing Then
                     m_MessageLabel.ShowErrorMessage(lException.Message)
                 End If
@@ -281,7 +286,7 @@ Public Class CApplPanel
 
     ''' <summary>
     ''' Prevents re-entry: Dispose disposes the hosted control, whose Disposed handler would
-    ''' otherwise call Dispose again.
+    ''' otherwise call Dispose again. Close sets it too, so that the panel outlives a failing control.
     ''' </summary>
     Private m_Disposing As Boolean
 

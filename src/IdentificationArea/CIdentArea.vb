@@ -383,9 +383,11 @@ Partial Public Class CIdentArea
         End If
 
         infocon = New CComponents
-        ' A new bitmap is built on every update; the source icon is drawn at the right end of the
-        ' label.
+        ' A new bitmap is built on every update, and the previous one released; the source icon is
+        ' drawn at the right end of the label.
+        Dim previousImage As Image = Me.lblLine3Label.Image
         Me.lblLine3Label.Image = New Bitmap(infocon.GetSourceImage(m_InfoLineParameter.Source))
+        If previousImage IsNot Nothing Then previousImage.Dispose()
         Me.lblLine3Label.ImageAlign = ContentAlignment.MiddleRight
 
         Me.DeviceInformation.Line3.Text = m_InfoLineParameter.Value
@@ -454,7 +456,9 @@ Partial Public Class CIdentArea
 
         IconImage = CType(m_ValueImageList(key), Icon)
 
+        Dim previousImage As Image = Me.lblLine3Text.Image
         Me.lblLine3Text.Image = IconImage.ToBitmap
+        If previousImage IsNot Nothing Then previousImage.Dispose()
 
     End Sub
 

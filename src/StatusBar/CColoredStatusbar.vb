@@ -84,11 +84,9 @@ Namespace StatusBar
             ' ToWin32 gives a COLORREF with red in the low byte, so Color.Red becomes 255 and
             ' Color.Blue 16711680.
             colorref = Drawing.ColorTranslator.ToWin32(aColor)
-            ' Callers keep the old colour whenever this returns False.
+            ' SB_SETBKCOLOR answers with the previous colour, 0 for black, so there is no failure to
+            ' report.
             retval = MIDETRA.DTM.GUI.Interface.CGUIHelpers.SendMessage(Me.Handle, 8193, 0, colorref) ' SB_SETBKCOLOR
-            If retval = 0 Then
-                Return False
-            End If
 
             Return True
         End Function  'SetStatusbarBackcolor
@@ -210,7 +208,9 @@ Namespace StatusBar
                 RectIcon.X += 1
                 ' DrawImageUnscaled draws at the image's own size from the rectangle's top-left
                 ' corner.
-                sbdevent.Graphics.DrawImageUnscaled(panelIcon.ToBitmap(), RectIcon)
+                Using iconBitmap As Bitmap = panelIcon.ToBitmap()
+                    sbdevent.Graphics.DrawImageUnscaled(iconBitmap, RectIcon)
+                End Using
             End If
 
             If (sbdevent.Panel.Text <> String.Empty) Then
@@ -239,7 +239,9 @@ Namespace StatusBar
                 Dim rectfText As RectangleF
                 rectfText = New RectangleF(rect.X, rect.Y, rect.Width, rect.Height)
                 ' At last, draw the text.
-                sbdevent.Graphics.DrawString(sbdevent.Panel.Text, Me.Font, New SolidBrush(Me.ForeColor), rectfText)
+                Using textBrush As New SolidBrush(Me.ForeColor)
+                    sbdevent.Graphics.DrawString(sbdevent.Panel.Text, Me.Font, textBrush, rectfText)
+                End Using
             End If  'sbdevent.Panel.Text <> String.Empty
         End Sub  'DrawPanel
 
@@ -412,14 +414,13 @@ Namespace StatusBar
         ''' Shadows the inherited BackColor, so code holding the control as Control or StatusBar
         ''' reaches the base property instead.
         ''' </summary>
-        <BrowsableAttribute(True), DefaultValue(GetType(Color), "White"), AmbientValue(GetType(Color), "Empty")> Public Shadows Property BackColor() As Color
+        <BrowsableAttribute(True), DefaultValue(GetType(Color), "Control"), AmbientValue(GetType(Color), "Empty")> Public Shadows Property BackColor() As Color
             Get
                 Return (m_BackColor)
             End Get
             Set(ByVal Value As Color)
                 If (m_BackColor.ToArgb <> Value.ToArgb) Then
-                    ' The stored colour only changes when the native control reports a nonzero
-                    ' result for the new colour.
+                    ' The stored colour changes together with the native control's.
                     If SetStatusbarBackcolor(Value) Then
                         m_BackColor = Value
                         UpdatePanelOwnerDraw()
@@ -456,6 +457,7 @@ Namespace StatusBar
                     blend.Positions = vsXpBlendPositions
                     brush.Blend = blend
                     e.Graphics.FillRectangle(brush, e.ClipRectangle)
+                    brush.Dispose()
                 End If  ' ((e.ClipRectangle.Height > 0) And (e.ClipRectangle.Width > 0))
             ElseIf (Me.m_PanelOwnerDraw) Then
                 Dim new_panel As StatusBarPanel
@@ -509,6 +511,7 @@ Namespace StatusBar
                     ' Fill the drawing region with the ownerdraw backcolor.
                     Dim aBrush As Brush = New SolidBrush(m_PanelBackColor)
                     grfx.FillRectangle(aBrush, new_rect)
+                    aBrush.Dispose()
 
                     ' The border goes on the uninset rectangle, just outside the filled area.
                     If (m_PanelBorderStyle <> StatusBarPanelBorderStyle.None) Then

@@ -317,7 +317,8 @@ Namespace StatusBar
       ' InitializeUserRolePanel also registers no images.
       If aPanelType <> StatusBarPanels.UserRole Then
         'The GetHicon function does not dispose the handle!!!
-        Dim hIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(image).GetHicon)
+        Dim tempBitmap As New System.Drawing.Bitmap(image)
+        Dim hIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(tempBitmap.GetHicon)
         If Not hIcon Is Nothing Then
           ' The new Icon is built from hIcon before the handle is destroyed. Swapping these two
           ' steps would build it from a freed handle. The Dispose override later calls DestroyIcon
@@ -327,6 +328,7 @@ Namespace StatusBar
           ' it.
           DestroyIcon(hIcon.Handle)
         End If
+        tempBitmap.Dispose()
       End If
       Return icon
     End Function

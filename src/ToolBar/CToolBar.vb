@@ -114,6 +114,7 @@ Public Class CToolBar
             tempIcon = New Icon(tempNewIcon, tempNewIcon.Size)
             DestroyIcon(tempNewIcon.Handle)
         End If
+        tempBitmap.Dispose()
 
         Return tempIcon
 
@@ -311,6 +312,7 @@ Public Class CToolBar
             ' Take the icon from the toolbar button and convert it to the size of the imagelist.
             Dim tempToolBarButtonIcon As New Icon(aToolBarButton.Icon, sysToolBar.ImageList.ImageSize)
             Dim tempToolBarButtonImage As Image = tempToolBarButtonIcon.ToBitmap
+            tempToolBarButtonIcon.Dispose()
             If sysToolBarButton.ImageIndex >= 0 Then
                 ' If the toolbar button has an image index (>= 0), replace the image.
                 sysToolBar.ImageList.Images(sysToolBarButton.ImageIndex) = tempToolBarButtonImage
