@@ -95,7 +95,7 @@ Public Class CCommonGUIColleague
         ElseIf aSelectedNode Is Nothing Then
             Return False
         Else
-            Dim ev As New CGUIControlEventData(46, aSelectedNode, aCommReq)
+            Dim ev As New CGUIControlEventData(ChangeEvents.CommunicationRequest, aSelectedNode, aCommReq)
             ' Any result other than Failed counts as sent.
             If ChangedGUI(ev, Me) = CGUIEventData.eResult.Failed Then
                 Return False
@@ -132,7 +132,7 @@ Public Class CCommonGUIColleague
     End Function
 
     Private Function GUIEvent(ByVal aEvent As IGUIObserver.GuiManEventType, Optional ByVal aEventParameter As Object = Nothing) As Boolean Implements IGUIObserver.GUIEvent
-        Dim ev As New CGUIControlEventData(47)
+        Dim ev As New CGUIControlEventData(ChangeEvents.DataModelUpdate)
 
         Dim ret As CGUIEventData.eResult = ChangedGUI(ev, Me)
         Return ret = CGUIEventData.eResult.HANDLED

@@ -575,7 +575,7 @@ Partial Public Class CGUIControl
 
     Private Function AfterGUISelectedNode(ByVal aSelectedNodeKey As String) As Boolean
         Dim cGUINavCtrlEvdat As CNavigationAreaEventData _
-            = New CNavigationAreaEventData(13, m_GUIDataServer)
+            = New CNavigationAreaEventData(ChangeEvents.NavigationSelectedNodeInfo, m_GUIDataServer)
 
         ' The selection is stored before the event is sent, so it stays changed even when the
         ' event is not handled.
@@ -593,7 +593,7 @@ Partial Public Class CGUIControl
     Private Function SelectNode(ByVal aSelectedNode As IGUINavigationNode) As Boolean
 
         Dim cGUINavCtrlEvdat As CNavigationAreaEventData _
-            = New CNavigationAreaEventData(9, m_GUIDataServer)
+            = New CNavigationAreaEventData(ChangeEvents.NavigationSelectNode, m_GUIDataServer)
 
         cGUINavCtrlEvdat.NavigationNode = aSelectedNode
 
@@ -614,7 +614,7 @@ Partial Public Class CGUIControl
         ' - PreState and State of the navigation node
 
         Dim cGUINavCtrlEvdat As CNavigationAreaEventData _
-            = New CNavigationAreaEventData(14)
+            = New CNavigationAreaEventData(ChangeEvents.NavigationUpdateNodeStates)
 
         If Me.DataExchange(cGUINavCtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED Then
             Return True
@@ -626,8 +626,8 @@ Partial Public Class CGUIControl
 
 
     ''' <summary>
-    ''' Node states are recomputed before event 14 is sent, so the GUI reads the new states. A
-    ''' Nothing node returns False and sends no event.
+    ''' Node states are recomputed before NavigationUpdateNodeStates is sent, so the GUI reads the
+    ''' new states. A Nothing node returns False and sends no event.
     ''' </summary>
     Private Function UpdateNodeStates(ByVal aNode As IGUINavigationNode) As Boolean
 
@@ -651,7 +651,7 @@ Partial Public Class CGUIControl
     Private Function UpdateParameterStates(ByVal aCyclicUpdate As Boolean) As Boolean
 
 
-        Dim cGUICtrlEvdat As CGUIControlEventData = New CGUIControlEventData(16)
+        Dim cGUICtrlEvdat As CGUIControlEventData = New CGUIControlEventData(ChangeEvents.ApplicationUpdateParameterStates)
         cGUICtrlEvdat.CyclicUpdate = aCyclicUpdate
 
         If Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED Then
@@ -665,7 +665,7 @@ Partial Public Class CGUIControl
     Private Function UpdateParameterActionDone() As Boolean
 
         Dim cAppAreaEvdat As CApplAreaEventData _
-            = New CApplAreaEventData(19)
+            = New CApplAreaEventData(ChangeEvents.ApplicationButtonParameterActionDone)
         Dim bSucceeded As Boolean = (Me.DataExchange(cAppAreaEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
 
         Return bSucceeded
@@ -678,7 +678,7 @@ Partial Public Class CGUIControl
         Dim cGUIIdentificationDat As IGUIIdentificationData = aDataServer.IdentificationData
 
         Dim cIdentAreaEvdat As CIdentEventData _
-            = New CIdentEventData(1, aDataServer)
+            = New CIdentEventData(ChangeEvents.IdentificationUpdate, aDataServer)
 
         Dim cConfEntries As Collections.Hashtable = aDataServer.GetTableEntries(System.Enum.GetName(GetType(namIf.TableNames), namIf.TableNames.Companies))
         cIdentAreaEvdat.ConfigurationEntries = cConfEntries
@@ -692,7 +692,7 @@ Partial Public Class CGUIControl
         Dim cMirror As IGUIMirror = aDataServer.Mirror
         Dim bIsPrintable As Boolean = cMirror.IsFunctionPrintable(Me.FunctionCall)
 
-        Dim cToolEvdat As CToolBarEventData = New CToolBarEventData(3, aDataServer, bIsPrintable)
+        Dim cToolEvdat As CToolBarEventData = New CToolBarEventData(ChangeEvents.ToolbarUpdate, aDataServer, bIsPrintable)
 
         Dim cConfEntries As Collections.Hashtable = aDataServer.GetTableEntries(System.Enum.GetName(GetType(namIf.TableNames), namIf.TableNames.DeviceCommands))
         cToolEvdat.ConfigurationEntries = cConfEntries
@@ -702,7 +702,7 @@ Partial Public Class CGUIControl
 
     Private Sub SetNavigationData(ByVal aDataServer As IGUIDataServer, ByVal aNavigationRootNode As IGUINavigationNode)
         If Not aNavigationRootNode Is Nothing Then
-            Dim cNavigationEvdat As CNavigationAreaEventData = New CNavigationAreaEventData(12, aDataServer)
+            Dim cNavigationEvdat As CNavigationAreaEventData = New CNavigationAreaEventData(ChangeEvents.NavigationSetTreeViewStructure, aDataServer)
             Dim cConfEntries As Collections.Hashtable = aDataServer.GetTableEntries(System.Enum.GetName(GetType(namIf.TableNames), namIf.TableNames.DeviceCommandGroupUsages))
             cNavigationEvdat.ConfigurationEntries = cConfEntries
             cNavigationEvdat.NavigationNode = aNavigationRootNode
@@ -721,7 +721,7 @@ Partial Public Class CGUIControl
 
         Dim cGUICmpDat As IGUIApplicationArea = aDataServer.ApplicationData
 
-        Dim cAppAreaEvdat As CApplAreaEventData = New CApplAreaEventData(15, cGUICmpDat)
+        Dim cAppAreaEvdat As CApplAreaEventData = New CApplAreaEventData(ChangeEvents.ApplicationUpdate, cGUICmpDat)
 
         Dim cConfEntries As Collections.Hashtable = aDataServer.GetTableEntries(System.Enum.GetName(GetType(namIf.TableNames), namIf.TableNames.DeviceCommandContents))
         cAppAreaEvdat.ConfigurationEntries = cConfEntries
@@ -732,7 +732,7 @@ Partial Public Class CGUIControl
 
     Private Sub SetActionAreaData(ByVal aDataServer As IGUIDataServer)
 
-        Dim cActionAreaEvdat As CActionAreaEventData = New CActionAreaEventData(22, aDataServer)
+        Dim cActionAreaEvdat As CActionAreaEventData = New CActionAreaEventData(ChangeEvents.ActionAreaUpdate, aDataServer)
 
         Dim cConfEntries As Collections.Hashtable = aDataServer.GetTableEntries(System.Enum.GetName(GetType(namIf.TableNames), namIf.TableNames.ActionAreaButtons))
         cActionAreaEvdat.ConfigurationEntries = cConfEntries
@@ -744,7 +744,7 @@ Partial Public Class CGUIControl
 
     Private Sub SetStatusBarData(ByVal aDataServer As IGUIDataServer)
         If Not Me.StatusBar Is Nothing Then
-            Dim cStatusBarEvdat As CStatusBarEventData = New CStatusBarEventData(25, Me.StatusBar.Panels)
+            Dim cStatusBarEvdat As CStatusBarEventData = New CStatusBarEventData(ChangeEvents.StatusBarUpdate, Me.StatusBar.Panels)
             ' GetStatusBarData fills the event before the table entries are attached.
             GetStatusBarData(cStatusBarEvdat)
             Dim cConfEntries As Collections.Hashtable = aDataServer.GetTableEntries(System.Enum.GetName(GetType(namIf.TableNames), namIf.TableNames.StatusBarButtons))
@@ -760,7 +760,7 @@ Partial Public Class CGUIControl
         Dim cStatusBarEvdat As CStatusBarEventData
         ' Without a status bar the function returns False, its default value.
         If Not Me.StatusBar Is Nothing Then
-            cStatusBarEvdat = New CStatusBarEventData(26, Me.StatusBar.Panels)
+            cStatusBarEvdat = New CStatusBarEventData(ChangeEvents.StatusBarSetLanguage, Me.StatusBar.Panels)
             GetStatusBarData(cStatusBarEvdat)
             Return (Me.DataExchange(cStatusBarEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
         End If
@@ -771,7 +771,7 @@ Partial Public Class CGUIControl
     Private Function SetCommonLanguage(ByVal aDataServer As IGUIDataServer, ByVal aLanguageId As Integer) As Boolean
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(36, aDataServer)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetLanguage, aDataServer)
         cGUICtrlEvdat.LanguageId = aLanguageId
         Return (Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
 
@@ -781,7 +781,7 @@ Partial Public Class CGUIControl
     Private Function SetUserLevel(ByVal aUserLevel As Integer) As Boolean
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(34, aUserLevel)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetUserLevel, aUserLevel)
         Return (Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
 
     End Function
@@ -789,20 +789,20 @@ Partial Public Class CGUIControl
     Private Function SetFDTUserRole(ByVal aFDTUserRole As namIf.UserRoleStates) As Boolean
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(33, aFDTUserRole)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetFDTUserRole, aFDTUserRole)
         Return (Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
 
     End Function
 
     ''' <summary>
-    ''' Going offline does four things before event 28 is sent. It closes a pending read or
+    ''' Going offline does four things before SetCommunication is sent. It closes a pending read or
     ''' write as done, stops the cyclic refresh of the active scheme, and clears the progress
-    ''' display with -1. Going online sends event 28 alone.
+    ''' display with -1. Going online sends SetCommunication alone.
     ''' </summary>
     Public Function SetCommunication(ByVal aSetCommunication As Boolean) As Boolean
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(28, aSetCommunication)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetCommunication, aSetCommunication)
 
         If aSetCommunication = False Then
             ' Without a selected node, a pushed Read or Write button is left as it is.
@@ -832,7 +832,7 @@ Partial Public Class CGUIControl
     Private Function SetConnectionState(ByVal aConnectionState As namIf.Remoting.ConnectionStates) As Boolean
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(29, aConnectionState)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetConnectionState, aConnectionState)
 
         Return (Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
 
@@ -841,7 +841,7 @@ Partial Public Class CGUIControl
     Private Function SetCommunicationInProgressState(ByVal aCommunicationInProgressState As namIf.Remoting.CommunicationInProgressStates) As Boolean
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(30, aCommunicationInProgressState)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetCommunicationInProgressState, aCommunicationInProgressState)
 
         Return (Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
 
@@ -850,7 +850,7 @@ Partial Public Class CGUIControl
     Private Function SetDataSourceState(ByVal aDataSourceState As namIf.Remoting.DataSourceStates) As Boolean
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(31, aDataSourceState)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetDataSourceState, aDataSourceState)
 
         ' A state the children did not handle returns False before any locking.
         If Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.NOT_HANDLED Then
@@ -886,7 +886,7 @@ Partial Public Class CGUIControl
     Private Function SetInstanceDataSetState(ByVal aInstanceDataSetState As namIf.Remoting.InstanceDataSetStates) As Boolean
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(32, aInstanceDataSetState)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetInstanceDataSetState, aInstanceDataSetState)
 
         Return (Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
 
@@ -900,7 +900,7 @@ Partial Public Class CGUIControl
         End If
 
         Dim cGUICtrlEvdat As CGUIControlEventData
-        cGUICtrlEvdat = New CGUIControlEventData(35, aPercent)
+        cGUICtrlEvdat = New CGUIControlEventData(ChangeEvents.SetProcessProgress, aPercent)
         Return (Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED)
 
     End Function
@@ -998,8 +998,8 @@ Partial Public Class CGUIControl
 
             m_ParameterInAction = Nothing
 
-            ' The result is False if either the state update or event 19 fails; both always
-            ' run.
+            ' The result is False if either the state update or ApplicationButtonParameterActionDone
+            ' fails; both always run.
             bSucceeded = Me.UpdateParameterAndNodeStates(False)
 
             ' Inform the application area that the action id is finished
@@ -1017,7 +1017,7 @@ Partial Public Class CGUIControl
 
     Private Function SetDoParameterAction() As Boolean
 
-        Dim cGUIEvData As New CApplAreaEventData(18)
+        Dim cGUIEvData As New CApplAreaEventData(ChangeEvents.ApplicationButtonParameterActionStart)
 
         Return (Me.DataExchange(cGUIEvData, Nothing) = CGUIEventData.eResult.HANDLED)
 
@@ -1085,7 +1085,7 @@ Partial Public Class CGUIControl
 
         End If
 
-        Dim cToolbarButtonEventData As CToolBarEventData = New CToolBarEventData(7, cToolbarButton)
+        Dim cToolbarButtonEventData As CToolBarEventData = New CToolBarEventData(ChangeEvents.ToolButtonActionDone, cToolbarButton)
 
         ' Enable the GUI
         Me.GuiEnable()
@@ -1564,7 +1564,7 @@ Partial Public Class CGUIControl
 
     ''' <summary>
     ''' The pushed Read or Write button is the record of a pending group transfer. UpdateGUI
-    ''' event 46 pushes it only after the mirror accepted the request.
+    ''' CommunicationRequest pushes it only after the mirror accepted the request.
     ''' </summary>
     Private Function ReadOrWriteOrActionIsActive() As Boolean
         If Me.ToolBar.Buttons(namToolb.ToolBarButtons.ReadParameter.ToString).Pushed _
@@ -1615,11 +1615,11 @@ Partial Public Class CGUIControl
             End If
         End If
 
-        ' Event 43 replaces 42 once AllowFinalPrepareToRelease has been called.
-        Dim selectedEventId As Int32 = 42
+        ' CloseGUIControlsForced replaces CloseGUIControls once AllowFinalPrepareToRelease has been called.
+        Dim selectedEventId As Int32 = ChangeEvents.CloseGUIControls
         If Me.m_AllowFinalPrepareToRelease Then
             'Allow the control to terminate now.
-            selectedEventId = 43
+            selectedEventId = ChangeEvents.CloseGUIControlsForced
         End If
 
         ' Check Exit of all control units
@@ -1656,7 +1656,7 @@ Partial Public Class CGUIControl
         Dim result As CGUIEventData.eResult = CGUIEventData.eResult.HANDLED
         ' Event ids not listed below are reported as HANDLED.
         Select Case aEventData.EventId
-            Case 11
+            Case ChangeEvents.NavigationAfterTreeViewSelected
                 Dim cNavEvData As CNavigationAreaEventData = CType(aEventData, CNavigationAreaEventData)
 
                 ' Get the CyclicRefreshTimer state
@@ -1715,7 +1715,7 @@ Partial Public Class CGUIControl
 
                 End If
 
-            Case 8
+            Case ChangeEvents.NavigationChanged
                 Dim cNavEvData As CNavigationAreaEventData = CType(aEventData, CNavigationAreaEventData)
                 If cNavEvData.Hidden Then
                     Me.Splitter1.Visible = False
@@ -1723,11 +1723,11 @@ Partial Public Class CGUIControl
                     Me.Splitter1.Visible = True
                 End If
 
-            Case 23
+            Case ChangeEvents.ActionAreaButtonClicked
                 Dim cActionAreaEvData As CActionAreaEventData = CType(aEventData, CActionAreaEventData)
                 ActionUpdateGUI(cActionAreaEvData.Button)
 
-            Case 24
+            Case ChangeEvents.CreateExternalControl
                 ' With the base CreateExternalControl, the event carries Nothing.
                 Dim cGUICtrlEvdat As CGUIControlEventData = CType(aEventData, CGUIControlEventData)
                 ' Create and return a control
@@ -1735,7 +1735,7 @@ Partial Public Class CGUIControl
                 cGUICtrlEvdat.IGUIDataControl = Me.CreateExternalControl(cGUICtrlEvdat.IExternalControl)
 
                 'Toolbar handling
-            Case 5, 6
+            Case ChangeEvents.ToolButtonClicked, ChangeEvents.ToolButtonDropDownMenuClicked
 
                 ' Without a selected node every toolbar action is refused, including the view
                 ' toggles below.
@@ -1815,13 +1815,13 @@ Partial Public Class CGUIControl
                 End Select
 
                 'should go to applappllication level, but is executed here in order to keep code small.
-            Case 17
+            Case ChangeEvents.ApplicationButtonParameterClicked
                 Dim cApplAreaEvDat As CApplAreaEventData = CType(aEventData, CApplAreaEventData)
                 If Not Me.DoParameterAction(cApplAreaEvDat.Parameter) Then
                     result = CGUIEventData.eResult.NOT_HANDLED
                 End If
 
-            Case 20
+            Case ChangeEvents.ApplicationDoGlobalValidate
                 Dim cApplAreaEvDat As CApplAreaEventData = CType(aEventData, CApplAreaEventData)
                 ' Parameter wert was set
                 ' inform GUIMirror about new data
@@ -1834,7 +1834,7 @@ Partial Public Class CGUIControl
             ' and added to m_ParametersProtectedByEdit once. The marks are removed by
             ' ResetParametersProtectedByEdit when a refresh, a read, a write or an action
             ' ends.
-            Case 21
+            Case ChangeEvents.ApplicationSetParameterValue
                 Dim cApplAreaEvDat As CApplAreaEventData = CType(aEventData, CApplAreaEventData)
                 If Me.m_Old_Cyclic_Refresh Then
                     If Not Me.m_CyclicRefreshId = String.Empty Then
@@ -1856,16 +1856,16 @@ Partial Public Class CGUIControl
                     result = CGUIEventData.eResult.NOT_HANDLED
                 End If
 
-            Case 44
+            Case ChangeEvents.ExceptionThrown
                 Dim cGUICtrlEvdat As CGUIControlEventData = CType(aEventData, CGUIControlEventData)
                 Me.TraceException(cGUICtrlEvdat.Exception, cGUICtrlEvdat.Method)
 
-            Case 45
+            Case ChangeEvents.Trace
                 Dim cGUICtrlEvdat As CGUIControlEventData = CType(aEventData, CGUIControlEventData)
                 Me.TraceMessage(cGUICtrlEvdat.Message, cGUICtrlEvdat.Method, cGUICtrlEvdat.Severity)
 
                 'Communication related
-            Case 46
+            Case ChangeEvents.CommunicationRequest
                 result = CGUIEventData.eResult.NOT_HANDLED
 
                 Dim cGUICtrlEvdat As CGUIControlEventData = CType(aEventData, CGUIControlEventData)
@@ -2040,7 +2040,7 @@ Partial Public Class CGUIControl
 
         'Prevent any pending global error message after completion of parameter exchange or before any new communication
         'request which should not be influenced by pending errors from previous (close) exchanges.
-        Dim cGUICtrlEvdat As CGUIControlEventData = New CGUIControlEventData(37)
+        Dim cGUICtrlEvdat As CGUIControlEventData = New CGUIControlEventData(ChangeEvents.Validate)
         If Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED Then
         End If
 
@@ -2054,14 +2054,14 @@ Partial Public Class CGUIControl
     Public Sub UpdateGUIControl(ByVal bUpdateState As Boolean) Implements namIf.IGUIControl.UpdateState
 
         ' Order: the overridable state update, then the reset of the global error message
-        ' buffers with event 48, then the node states of the data set root.
+        ' buffers with InvokedDataModelUpdate, then the node states of the data set root.
         If bUpdateState Then
             ' Update main states
             Me.UpdateGUIStates()
         End If
 
         'Reset buffers of global error message.
-        Dim cGUICtrlEvdat As CGUIControlEventData = New CGUIControlEventData(48)
+        Dim cGUICtrlEvdat As CGUIControlEventData = New CGUIControlEventData(ChangeEvents.InvokedDataModelUpdate)
         If Me.DataExchange(cGUICtrlEvdat, Nothing) = CGUIEventData.eResult.HANDLED Then
         End If
 
@@ -2101,7 +2101,7 @@ Partial Public Class CGUIControl
 
             ' Inform the GUI
             Dim cGUIControlyEvData As CGUIControlEventData
-            cGUIControlyEvData = New CGUIControlEventData(40)
+            cGUIControlyEvData = New CGUIControlEventData(ChangeEvents.ControlsDisable)
 
             ' If the children do not handle the first disable, the counter stays 0 and False
             ' is returned, so the next call sends the event again.
@@ -2137,7 +2137,7 @@ Partial Public Class CGUIControl
 
                 ' Inform the GUI
                 Dim cGUIControlyEvData As CGUIControlEventData
-                cGUIControlyEvData = New CGUIControlEventData(41)
+                cGUIControlyEvData = New CGUIControlEventData(ChangeEvents.ControlsEnable)
 
                 ' The counter is decremented below even when the enable event was not handled.
                 If Me.DataExchange(cGUIControlyEvData, Nothing) = CGUIEventData.eResult.HANDLED Then
@@ -2172,7 +2172,7 @@ Partial Public Class CGUIControl
         If Me.m_nLocked = 0 Then
             ' lock only if this is the first lock call
             Dim cGUIControlyEvData As CGUIControlEventData
-            cGUIControlyEvData = New CGUIControlEventData(38)
+            cGUIControlyEvData = New CGUIControlEventData(ChangeEvents.ControlsLock)
             If Me.DataExchange(cGUIControlyEvData, Nothing) = CGUIEventData.eResult.HANDLED Then
                 Me.m_nLocked = Me.m_nLocked + 1
                 ' After a successful lock the states are refreshed, which also runs the
@@ -2202,7 +2202,7 @@ Partial Public Class CGUIControl
             If Me.m_nLocked = 1 Then
                 ' unlock only if the last lock is removed not in case of nesting.
                 Dim cGUIControlyEvData As CGUIControlEventData
-                cGUIControlyEvData = New CGUIControlEventData(39)
+                cGUIControlyEvData = New CGUIControlEventData(ChangeEvents.ControlsUnLock)
 
                 ' The counter returns to 0 even when the unlock event is not handled; the
                 ' state refresh runs only when it was handled.
@@ -2401,7 +2401,8 @@ Partial Public Class CGUIControl
     Private m_AllowFinalPrepareToRelease As Boolean
 
     ''' <summary>
-    ''' Only switches the exit event of CloseGUIControls from 42 to 43; the flag is never reset.
+    ''' Only switches the exit event of CloseGUIControls to CloseGUIControlsForced; the flag is never
+    ''' reset.
     ''' </summary>
     Public Sub AllowFinalPrepareToRelease() Implements namIf.IGUIControl.AllowFinalPrepareToRelease
 
@@ -2483,7 +2484,7 @@ Partial Public Class CGUIControl
 
 
     ''' <summary>
-    ''' Hook for event 20; the base does nothing.
+    ''' Hook for ApplicationDoGlobalValidate; the base does nothing.
     ''' </summary>
     Protected Overridable Sub GuiUpdateAll(ByVal aDoGlobalValidate As Boolean)
 
@@ -2515,7 +2516,7 @@ Partial Public Class CGUIControl
     End Sub
 
     ''' <summary>
-    ''' The returned control goes out with event 24; the base returns Nothing.
+    ''' The returned control goes out with CreateExternalControl; the base returns Nothing.
     ''' </summary>
     Protected Overridable Function CreateExternalControl(ByVal aIExternalControl As namIf.Remoting.IGUIExternalControl) As namIf.IGUIDataControl
         Return Nothing

@@ -13,7 +13,7 @@ Public Class NavigationTests
             Assert.Equal("Device|Measurement|Setup", root.Text & "|" & root.Nodes(0).Text & "|" & root.Nodes(1).Text)
             fx.Tree.SelectedNode = root.Nodes(0)
             fx.Pump()
-            ' The recording starts only after every area took event 13.
+            ' The recording starts only after every area took NavigationSelectedNodeInfo.
             Assert.EndsWith(".MEAS", fx.Control.GetGuiNodeId())
             Assert.Equal(fx.Control.GetGuiNodeId(), fx.Server.DeviceMirror.RecordingId)
         End Using
@@ -27,7 +27,8 @@ Public Class NavigationTests
             fx.Pump()
             Assert.Same(root, fx.Tree.SelectedNode)
             Assert.EndsWith(".ROOT", fx.Control.GetGuiNodeId())
-            ' Event 14 after the selection redrew the root with the state of its parameters.
+            ' NavigationUpdateNodeStates after the selection redrew the root with the state of its
+            ' parameters.
             Assert.Equal(CInt(TreeNodeStates.ExpandedInvalidModified), root.ImageIndex)
         End Using
     End Sub

@@ -976,7 +976,7 @@ Partial Public Class CApplicationArea
             End Select
 
             If Not _IsNotHandled Then
-                ' The entries come from the DeviceCommandContents table (event 15).
+                ' The entries come from the DeviceCommandContents table (ApplicationUpdate).
                 Dim _TableName As String = [Enum].GetName(GetType(TableNames), TableNames.DeviceCommandContents)
                 ' Unknown keys are reported as Error, and known keys with unusable values as
                 ' Information.
@@ -1116,7 +1116,8 @@ Partial Public Class CApplicationArea
                 UpdateEnabled(False)
 
             Case UIEvents.ActionEnds
-                ' 19 also follows a done call with another id, which leaves the GUI disabled (40).
+                ' ActionEnds also follows a done call with another id, which leaves the GUI disabled
+                ' (ControlsDisable).
                 If Not m_DisableRequested Then
                     UpdateEnabled(True)
                     m_ParameterActionActive = False

@@ -6,8 +6,8 @@ Imports MIDETRA.DTM.Global.Tracing
 Namespace NavigationArea
 ''' <summary>
 ''' Tree of the groups under the navigation root, as a mediator colleague. A selection is asked
-''' for with event 10 (refused while edits are pending) and announced with event 11; the area's
-''' visibility goes out with event 8.
+''' for with NavigationBeforeTreeViewSelected (refused while edits are pending) and announced with
+''' NavigationAfterTreeViewSelected; the area's visibility goes out with NavigationChanged.
 ''' </summary>
 Public Class CNavigationArea
     Inherits CCommonGUIColleague
@@ -23,8 +23,8 @@ Public Class CNavigationArea
 
     Private m_GUIDataServer As IGUIDataServer
     ''' <summary>
-    ''' The node last announced with event 11. The TreeView's own select events for this node
-    ''' send nothing: under Mono they come late, once the handle exists.
+    ''' The node last announced with NavigationAfterTreeViewSelected. The TreeView's own select
+    ''' events for this node send nothing: under Mono they come late, once the handle exists.
     ''' </summary>
     Private m_SelectedTreeNode As TreeNode
     Private m_Hidden As Boolean
@@ -45,7 +45,8 @@ Public Class CNavigationArea
     End Sub
 
     Private Sub AddTreeNode(ByVal aTreeNodes As TreeNodeCollection, ByVal aNode As IGUINavigationNode)
-        ' The key is the node's name, so Find and the events 10 and 11 use the group key.
+        ' The key is the node's name, so Find, NavigationBeforeTreeViewSelected and
+        ' NavigationAfterTreeViewSelected use the group key.
         Dim lTreeNode As TreeNode = aTreeNodes.Add(aNode.Key, aNode.Label)
         lTreeNode.Tag = aNode
         For Each lChild As IGUINavigationNode In aNode.ChildNodes
@@ -80,29 +81,31 @@ Public Class CNavigationArea
     End Sub
 
     ''' <summary>
-    ''' Event 10 with the key of the node about to be selected. The application area answers
-    ''' User_Error while the shown group has pending edits.
+    ''' NavigationBeforeTreeViewSelected with the key of the node about to be selected. The
+    ''' application area answers User_Error while the shown group has pending edits.
     ''' </summary>
     Private Function AllowSelection(ByVal aTreeNode As TreeNode) As Boolean
-        Dim lEventData As New CNavigationAreaEventData(10, m_GUIDataServer)
+        Dim lEventData As New CNavigationAreaEventData(ChangeEvents.NavigationBeforeTreeViewSelected, m_GUIDataServer)
         lEventData.SelectedNodeKey = aTreeNode.Name
         Return ChangedGUI(lEventData, Me) <> CGUIEventData.eResult.User_Error
     End Function
 
     ''' <summary>
-    ''' Event 11; CGUIControl answers with 13 (the new node for all areas) and 14.
+    ''' NavigationAfterTreeViewSelected; CGUIControl answers with NavigationSelectedNodeInfo (the new
+    ''' node for all areas) and NavigationUpdateNodeStates.
     ''' </summary>
     Private Function AnnounceSelection(ByVal aTreeNode As TreeNode) As Boolean
         m_SelectedTreeNode = aTreeNode
-        Dim lEventData As New CNavigationAreaEventData(11, m_GUIDataServer)
+        Dim lEventData As New CNavigationAreaEventData(ChangeEvents.NavigationAfterTreeViewSelected, m_GUIDataServer)
         lEventData.SelectedNodeKey = aTreeNode.Name
         lEventData.SelectedNodeIndex = aTreeNode.Index
         Return ChangedGUI(lEventData, Me) = CGUIEventData.eResult.HANDLED
     End Function
 
     ''' <summary>
-    ''' Event 9 sends 10 and 11 itself: under Mono a TreeView without a handle raises no select
-    ''' events when SelectedNode is set.
+    ''' NavigationSelectNode sends NavigationBeforeTreeViewSelected and NavigationAfterTreeViewSelected
+    ''' itself: under Mono a TreeView without a handle raises no select events when SelectedNode is
+    ''' set.
     ''' </summary>
     Private Function SelectNode(ByVal aNode As IGUINavigationNode) As Boolean
         If aNode Is Nothing Then
@@ -118,10 +121,10 @@ Public Class CNavigationArea
     End Function
 
     ''' <summary>
-    ''' Event 8: the tool bar's ShowNavigationArea button and the splitter follow it.
+    ''' NavigationChanged: the tool bar's ShowNavigationArea button and the splitter follow it.
     ''' </summary>
     Private Sub SendVisibility()
-        Dim lEventData As New CNavigationAreaEventData(8)
+        Dim lEventData As New CNavigationAreaEventData(ChangeEvents.NavigationChanged)
         lEventData.Hidden = m_Hidden
         ChangedGUI(lEventData, Me)
     End Sub
@@ -167,7 +170,7 @@ Public Class CNavigationArea
 
     Public Overrides Function UpdateGUI(ByVal aEventData As CGUIEventData) As CGUIEventData.eResult
         Select Case aEventData.EventId
-            Case 12
+            Case ChangeEvents.NavigationSetTreeViewStructure
                 Dim lNavEventData As CNavigationAreaEventData = CType(aEventData, CNavigationAreaEventData)
                 m_GUIDataServer = lNavEventData.GUIDataServer
                 m_SelectedTreeNode = Nothing
@@ -180,16 +183,16 @@ Public Class CNavigationArea
                 End If
                 ' The tool bar creates its button released although the area is shown.
                 SendVisibility()
-            Case 9
+            Case ChangeEvents.NavigationSelectNode
                 Dim lNavEventData As CNavigationAreaEventData = CType(aEventData, CNavigationAreaEventData)
                 m_GUIDataServer = lNavEventData.GUIDataServer
                 If SelectNode(lNavEventData.NavigationNode) Then
                     Return CGUIEventData.eResult.HANDLED
                 End If
                 Return CGUIEventData.eResult.NOT_HANDLED
-            Case 14
+            Case ChangeEvents.NavigationUpdateNodeStates
                 UpdateNodeImages(Me.tvNavigation.Nodes)
-            Case 5
+            Case ChangeEvents.ToolButtonClicked
                 Dim lToolBarEventData As ToolBar.CToolBarEventData = CType(aEventData, ToolBar.CToolBarEventData)
                 If lToolBarEventData.Button.Key = ToolBar.ToolBarButtons.ShowNavigationArea.ToString Then
                     ' The button still shows the old state: pushed while the area is shown.
@@ -197,9 +200,9 @@ Public Class CNavigationArea
                     Me.Visible = Not m_Hidden
                     SendVisibility()
                 End If
-            Case 40, 41
+            Case ChangeEvents.ControlsDisable, ChangeEvents.ControlsEnable
                 ' With IGNORE_DISABLING set to True, Disable leaves the tree usable.
-                Me.Enabled = (aEventData.EventId = 41) Or m_IgnoreDisabling
+                Me.Enabled = (aEventData.EventId = ChangeEvents.ControlsEnable) Or m_IgnoreDisabling
         End Select
         Return CGUIEventData.eResult.UNDEFINED
     End Function

@@ -3,8 +3,10 @@ Imports MIDETRA.DTM.GUI.Interface.Remoting
 Namespace NavigationArea
 
     ''' <summary>
-    ''' Event data of the navigation events: the node to select or the selected node (9, 12, 13),
-    ''' the key and index of the node being selected (10, 11) and the area's visibility (8).
+    ''' Event data of the navigation events: the node to select or the selected node
+    ''' (NavigationSelectNode, NavigationSetTreeViewStructure, NavigationSelectedNodeInfo), the key
+    ''' and index of the node being selected (NavigationBeforeTreeViewSelected,
+    ''' NavigationAfterTreeViewSelected) and the area's visibility (NavigationChanged).
     ''' </summary>
     Public Class CNavigationAreaEventData
         Inherits CGUIEventServerData

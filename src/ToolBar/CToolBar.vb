@@ -479,7 +479,7 @@ Public Class CToolBar
             Exit Sub
         End If
 
-        ' m_GUIMirror is set by event 3, which must have arrived before this runs.
+        ' m_GUIMirror is set by ToolbarUpdate, which must have arrived before this runs.
         Dim tempRootNode As IGUINavigationNode = Me.m_GUIMirror.GetRootGroupOfFunction(Nothing)
         Try
             ' Set ReadParameter Buttons and related menu
@@ -801,14 +801,14 @@ Public Class CToolBar
     Public Overrides Function UpdateGUI(ByVal aEventData As MIDETRA.DTM.GUI.Pattern.Mediator.CGUIEventData) As CGUIEventData.eResult
         ' Every event is answered with Changed, whether or not it was handled.
         Select Case aEventData.EventId
-            Case 34
+            Case ChangeEvents.SetUserLevel
                 ' Set UserLevel
                 Dim iEventData As CGUIControlEventData = CType(aEventData, CGUIControlEventData)
                 Me.m_UserLevel = iEventData.UserLevel
                 Me.SetToolBarButtonsEnableState(Me.m_Locked, Me.m_Disabled, Me.m_CommunicationIsSet)
-            Case 5
+            Case ChangeEvents.ToolButtonClicked
                 ' nothing to do since the tool bar already has a change state
-            Case 2
+            Case ChangeEvents.IdentificationVisibleChanged
                 ' Visibility of the identification area has been toggled
                 Try
                     Dim iEventData As MIDETRA.DTM.GUI.Controls.IdentificationArea.CIdentEventData = CType(aEventData, MIDETRA.DTM.GUI.Controls.IdentificationArea.CIdentEventData)
@@ -817,7 +817,7 @@ Public Class CToolBar
                 Catch e As ArgumentOutOfRangeException
                     ' Ignore further processing
                 End Try
-            Case 8
+            Case ChangeEvents.NavigationChanged
                 ' Visibility of the navigation area has been toggled
                 Try
                     Dim iEventData As CNavigationAreaEventData = CType(aEventData, CNavigationAreaEventData)
@@ -828,7 +828,7 @@ Public Class CToolBar
                 End Try
             ' The communication state is cached, so later lock and disable events evaluate against
             ' it.
-            Case 28
+            Case ChangeEvents.SetCommunication
                 Dim iEventData As CGUIControlEventData = CType(aEventData, CGUIControlEventData)
                 If Not iEventData Is Nothing Then
                     ' cache communication status
@@ -836,7 +836,7 @@ Public Class CToolBar
                     ' set common button controls.
                     Me.SetToolBarButtonsEnableState(Me.m_Locked, Me.m_Disabled, Me.m_CommunicationIsSet)
                 End If
-            Case 7
+            Case ChangeEvents.ToolButtonActionDone
                 ' Communication result received
                 Dim iEventData As CToolBarEventData = CType(aEventData, CToolBarEventData)
                 If Not iEventData Is Nothing Then
@@ -844,17 +844,18 @@ Public Class CToolBar
                     ' request.
                     Me.m_ToolBarButtons.Item(iEventData.Button.Key).Pushed = False
                 End If
-            Case 13
+            Case ChangeEvents.NavigationSelectedNodeInfo
                 ' By changing the focus with the command 'ChangeSelectedNode' of the 
                 '  navigation-area
                 Dim iEventData As CNavigationAreaEventData = CType(aEventData, CNavigationAreaEventData)
                 If Not iEventData Is Nothing Then
-                    ' Only the node is stored here; the enable states are refreshed by event 14.
+                    ' Only the node is stored here; the enable states are refreshed by
+                    ' NavigationUpdateNodeStates.
                     Me.m_SelTreeNode = iEventData.NavigationNode
                 End If
-            Case 14
+            Case ChangeEvents.NavigationUpdateNodeStates
                 Me.SetToolBarButtonsEnableState(Me.m_Locked, Me.m_Disabled, Me.m_CommunicationIsSet)
-            Case 3
+            Case ChangeEvents.ToolbarUpdate
                 Dim iEventData As CToolBarEventData = CType(aEventData, CToolBarEventData)
                 ' The dictionary is read before m_GUIMirror is set; SetConfiguration below needs
                 ' m_GUIMirror for the application path.
@@ -873,26 +874,26 @@ Public Class CToolBar
                         End If
                     End If
                 End If
-            Case 36
+            Case ChangeEvents.SetLanguage
                 ' change language of tooltips to local language
                 Dim iEventData As CGUIControlEventData = CType(aEventData, CGUIControlEventData)
                 If Not iEventData Is Nothing Then
                     Me.GetDictionaryText(iEventData.GUIDataServer)
                 End If
-            Case 38
+            Case ChangeEvents.ControlsLock
                 Me.m_Locked = True
                 Me.SetToolBarButtonsEnableState(Me.m_Locked, Me.m_Disabled, Me.m_CommunicationIsSet)
-            Case 39
+            Case ChangeEvents.ControlsUnLock
                 Me.m_Locked = False
                 Me.SetToolBarButtonsEnableState(Me.m_Locked, Me.m_Disabled, Me.m_CommunicationIsSet)
-            Case 40
+            Case ChangeEvents.ControlsDisable
                 ' With IGNORE_DISABLING the flag is left unchanged, but the states are still
                 ' re-evaluated.
                 If Not Me.m_IgnoreDisabling Then
                     Me.m_Disabled = True
                 End If
                 Me.SetToolBarButtonsEnableState(Me.m_Locked, Me.m_Disabled, Me.m_CommunicationIsSet)
-            Case 41
+            Case ChangeEvents.ControlsEnable
                 If Not Me.m_IgnoreDisabling Then
                     Me.m_Disabled = False
                 End If
@@ -904,8 +905,8 @@ Public Class CToolBar
 
     ' Sends the current state of the button clicked to all other GUI areas.
     Private Sub ChangedGUIButtonClicked(ByVal aToolBarButton As CToolBarButton)
-        ' Event 5 carries the clicked button's state to the other areas.
-        Dim iEventData As New CToolBarEventData(5, aToolBarButton)
+        ' ToolButtonClicked carries the clicked button's state to the other areas.
+        Dim iEventData As New CToolBarEventData(ChangeEvents.ToolButtonClicked, aToolBarButton)
 
         If ChangedGUI(iEventData, Me) = CGUIEventData.eResult.NotChanged AndAlso aToolBarButton.Pushed Then
             ' No other GUI area could change to an optained state
@@ -917,14 +918,14 @@ Public Class CToolBar
     ' (Attention: Do not change any internal toolbar properties during acknowledement
     ' processing.)
     Private Sub ChangedGUIButtonCreated(ByVal aToolBarButton As CToolBarButton)
-        Dim iEventData As New CToolBarEventData(4, aToolBarButton)
+        Dim iEventData As New CToolBarEventData(ChangeEvents.ToolButtonCreated, aToolBarButton)
         ChangedGUI(iEventData, Me)
     End Sub
 
     ' Sends the current state of the dropdownbutton clicked - therefor includes which menuitem
     ' was clicked - to all other GUI areas.
     Private Sub ChangedGUIDropDownButtonClicked(ByVal aToolBarButton As CToolBarButton, ByVal aMenuItem As MenuItem)
-        Dim iEventData As New CToolBarEventData(6, aToolBarButton, aMenuItem)
+        Dim iEventData As New CToolBarEventData(ChangeEvents.ToolButtonDropDownMenuClicked, aToolBarButton, aMenuItem)
 
         ' If no other area accepted the selection, a pushed button is released so that it does not
         ' stay pressed.
@@ -1227,8 +1228,9 @@ Public Class CToolBar
 
                     ChangedGUIDropDownButtonClicked(m_CurrDropDownButton, iSelMenuItem)
 
-                ' Print selections arrive here. They toggle the pushed state and send event 6 with
-                ' the chosen menu item. The print has no done call: the button is released after it.
+                ' Print selections arrive here. They toggle the pushed state and send
+                ' ToolButtonDropDownMenuClicked with the chosen menu item. The print has no done call:
+                ' the button is released after it.
                 Case Else
                     ' Either read/write all or node parameters - without use of RaiseCommunicationRequest
                     m_CurrDropDownButton.Pushed = Not m_CurrDropDownButton.Pushed

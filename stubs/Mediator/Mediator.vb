@@ -47,7 +47,7 @@ Namespace Global.MIDETRA.DTM.GUI.Pattern.Mediator
             eGUI_EV_R_ToolBarButtonChanged = 5
             eGUI_EV_ValueIconIndexDefined = 15
             eGUI_EV_UpdateAdditionalInfoLine = 16
-            ' No sender: SetLanguage re-reads the texts with event 1.
+            ' No sender: SetLanguage re-reads the texts with eGUI_EV_DeviceIdentChanged.
             eGUI_EV_HelpSettingChanged = 1001
         End Enum
 
