@@ -393,11 +393,11 @@ Namespace StatusBar
           Case CommunicationInProgressStates.CommunicationInProgress
             m_Images.Add(New CImage(StatusBarPanels.CommunicationInProgress, CInt(eCommunicationInProgressState), aImageList.Images(6)))
             'rotate image
-            Dim image1 As System.Drawing.Image = aImageList.Images(6)
-            image1.RotateFlip(System.Drawing.RotateFlipType.Rotate90FlipNone)
+            Dim rotatedImage As System.Drawing.Image = aImageList.Images(6)
+            rotatedImage.RotateFlip(System.Drawing.RotateFlipType.Rotate90FlipNone)
             ' The second image sits at icon index 1, rotated 90 degrees and flagged animated. The
             ' index 0 entry is added from a separate Images(6) call just before it.
-            m_Images.Add(New CImage(StatusBarPanels.CommunicationInProgress, CInt(eCommunicationInProgressState), 1, True, image1))
+            m_Images.Add(New CImage(StatusBarPanels.CommunicationInProgress, CInt(eCommunicationInProgressState), 1, True, rotatedImage))
         End Select
         newState.Icon = GetIcon(StatusBarPanels.CommunicationInProgress, CInt(eCommunicationInProgressState))             '< STATUS IMAGE
         ' Passed as Icon2 with the animated flag set. For the None state the index 1 lookup finds

@@ -545,28 +545,22 @@ Public Class CToolBar
         Dim iBoolFound As Boolean
         Dim iIntFound As Boolean
         Dim iKey As String
-        Dim iElement As String
         Dim iColor As Color
         Dim iValueString, iField As String
         Dim iValue As Boolean
         Dim tempFieldArray() As String
         Dim iInfo As String
         Dim iToolBarButton As CToolBarButton
-        Dim iIndex As Integer
-        Dim iButtonKey As String
         Dim iButtonIndex As Integer
-        Dim iToolBarButton1 As CToolBarButton
-        Dim tempDropDownMenuArray() As String
+        Dim iCyclicRefreshButton As CToolBarButton
         Dim tempDefault As Boolean
         Dim iMenu As MenuItem
         Dim iDropDownMenu As ContextMenu
         Dim tempIntervalDouble As Double
         Dim itemString As String
-        Dim itemString1 As String
+        Dim iDefaultMarkIndex As Integer
         Dim itemDouble As Double
-        Dim itemInfo As String
         Dim i As Integer
-        Dim tempStruct() As String
 
         For Each iKey In aConfEntries.Keys
             ' Get value from configuration file and store it
@@ -625,20 +619,20 @@ Public Class CToolBar
                     End If
                 Case ToolBarOption.CYCLIC_REFRESH_SECONDS.ToString
                     ' Get the tool button for cyclic refresh
-                    iToolBarButton1 = Me.m_ToolBarButtons(ToolBarButtons.CyclicRefresh.ToString)
+                    iCyclicRefreshButton = Me.m_ToolBarButtons(ToolBarButtons.CyclicRefresh.ToString)
                     ' Hashtable keys come in no defined order, so BUTTON_VISIBLE may be applied
                     ' before or after this entry. The interval list is built only if the button is
                     ' visible at the moment this key is reached.
-                    If iToolBarButton1.Visible Then
+                    If iCyclicRefreshButton.Visible Then
                         tempFieldArray = (iValueString.Replace(" ", "")).Split( _
                                                     New Char() {","})
 
                         If tempFieldArray.Length > 0 Then
-                            If iToolBarButton1.DropDownMenu Is Nothing Then
-                                iToolBarButton1.Style = ToolBarButtonStyle.DropDownButton
-                                iToolBarButton1.DropDownMenu = New ContextMenu
+                            If iCyclicRefreshButton.DropDownMenu Is Nothing Then
+                                iCyclicRefreshButton.Style = ToolBarButtonStyle.DropDownButton
+                                iCyclicRefreshButton.DropDownMenu = New ContextMenu
                             End If
-                            iDropDownMenu = iToolBarButton1.DropDownMenu
+                            iDropDownMenu = iCyclicRefreshButton.DropDownMenu
 
                             tempDefault = False
 
@@ -677,9 +671,9 @@ Public Class CToolBar
                                         ' not, and a field without D gives -1. If several fields
                                         ' are marked, all of them are checked and the last one
                                         ' sets the default.
-                                        itemString1 = iField.IndexOf("D")
+                                        iDefaultMarkIndex = iField.IndexOf("D")
                                         'check if the retrieved values are default --> marked with a D in config (case sensetive)
-                                        If itemString1 > 0 Then
+                                        If iDefaultMarkIndex > 0 Then
                                             iMenu.Checked = True
                                             tempDefault = True
                                             m_CyclicRefreshSecDefault = itemDouble
@@ -708,7 +702,7 @@ Public Class CToolBar
                                 iDropDownMenu.Dispose()
                                 iDropDownMenu = Nothing
 
-                                iToolBarButton1.Style = ToolBarButtonStyle.PushButton
+                                iCyclicRefreshButton.Style = ToolBarButtonStyle.PushButton
 
                             End If
                             iBoolFound = True
