@@ -3,7 +3,7 @@ Imports ICS.DTM.GUI.ParameterGrid
 Imports MIDETRA.DTM.GUI.Interface
 Imports MIDETRA.DTM.GUI.Interface.Remoting
 
-''' <summary>Jobs 3, 8, 16 and 18: the parameter grid of the application area, its edits and actions, external controls.</summary>
+''' <summary>The parameter grid of the application area, its edits and actions, external controls.</summary>
 Public Class ApplicationTests
 
     Private Shared Function Grid(ByVal aFixture As CFixture) As CSimpleParametersView

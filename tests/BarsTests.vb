@@ -6,8 +6,8 @@ Imports MIDETRA.DTM.GUI.Controls.ToolBar
 Imports MIDETRA.DTM.GUI.Interface
 
 ''' <summary>
-''' Jobs 9, 10, 13, 14, 15, 17, 20 and 21: identification area, tool bar and action area driven by
-''' the stand-in host and by clicks (the tool bar's own click handlers; a menu is never shown).
+''' Identification area, tool bar and action area driven by the stand-in host and by clicks
+''' (the tool bar's own click handlers; a menu is never shown).
 ''' </summary>
 Public Class BarsTests
 

@@ -2,7 +2,7 @@ Imports HostStandIn
 Imports MIDETRA.DTM.GUI.Controls
 
 ''' <summary>
-''' Jobs 4, 5, 6, 7, 11 and 19: read, write, cyclic refresh, print, going offline and closing
+''' Read, write, cyclic refresh, print, going offline and closing
 ''' during a transfer, from the tool bar through CGUIControl to the stand-in host and back.
 ''' The default device holds MEAS.PV = 1.5 in the cache and 2.5 in the device.
 ''' </summary>

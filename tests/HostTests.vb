@@ -1,6 +1,6 @@
 Imports HostStandIn
 
-''' <summary>Jobs 1 and 20: a host shows a device through Init; traces.</summary>
+''' <summary>A host shows a device through Init; traces.</summary>
 Public Class HostTests
 
     <Fact>

@@ -1,7 +1,7 @@
 Imports MIDETRA.DTM.GUI.Controls
 Imports MIDETRA.DTM.GUI.Controls.NavigationArea
 
-''' <summary>Jobs 2 and 9: select a group in the navigation tree; hide and show the tree.</summary>
+''' <summary>Select a group in the navigation tree; hide and show the tree.</summary>
 Public Class NavigationTests
 
     <Fact>

@@ -3,8 +3,8 @@ Imports MIDETRA.DTM.GUI.Interface
 Imports MIDETRA.DTM.GUI.Interface.Remoting
 
 ''' <summary>
-''' Job 12 and the role panel of job 13: the host's state calls show on the status-bar panels;
-''' the StatusBarButtons entries.
+''' The host's state calls, the user role among them, show on the status-bar panels; the
+''' StatusBarButtons entries.
 ''' </summary>
 Public Class StatusBarTests
 
