@@ -173,19 +173,19 @@ Public Class CToolBar
         ' DropDownMenu for ReadParameters (Note: Menu entries are within the same order as the
         ' parameter node functions)
         tempDropDownMenu = New ContextMenu
-        ' The menu positions 0, 1 and 2 must match ParameterSubset and the indexes 0..2 used in
-        ' SetToolBarButtonsEnableState. GetGuiCommunicationRequestByMenuItem maps by
-        ' MenuItem.Index, and the dictionary keys end in DropDown0..2.
+        ' The menu positions must match ParameterSubset, by which SetToolBarButtonsEnableState
+        ' picks the items. GetGuiCommunicationRequestByMenuItem maps by MenuItem.Index, and the
+        ' dictionary keys end in DropDown0..2.
         tempMenuItem = tempDropDownMenu.MenuItems.Add("Read all parameters")
-        tempMenuItem.Index = 0
+        tempMenuItem.Index = ParameterSubset.AllParameter
         AddHandler tempMenuItem.Click, AddressOf DropDownMenu_Click
 
         tempMenuItem = tempDropDownMenu.MenuItems.Add("Read parameters of displayed directoy")
-        tempMenuItem.Index = 1
+        tempMenuItem.Index = ParameterSubset.NodeParameter
         AddHandler tempMenuItem.Click, AddressOf DropDownMenu_Click
 
         tempMenuItem = tempDropDownMenu.MenuItems.Add("Read parameters of displayed directoy and sub-directories")
-        tempMenuItem.Index = 2
+        tempMenuItem.Index = ParameterSubset.NodeAndChildParameter
         AddHandler tempMenuItem.Click, AddressOf DropDownMenu_Click
 
         tempToolBarButton.DropDownMenu = tempDropDownMenu
@@ -206,15 +206,15 @@ Public Class CToolBar
         '' parameter node functions)
         tempDropDownMenu = New ContextMenu
         tempMenuItem = tempDropDownMenu.MenuItems.Add("Write all parameters")
-        tempMenuItem.Index = 0
+        tempMenuItem.Index = ParameterSubset.AllParameter
         AddHandler tempMenuItem.Click, AddressOf DropDownMenu_Click
 
         tempMenuItem = tempDropDownMenu.MenuItems.Add("Write parameters of displayed directoy")
-        tempMenuItem.Index = 1
+        tempMenuItem.Index = ParameterSubset.NodeParameter
         AddHandler tempMenuItem.Click, AddressOf DropDownMenu_Click
 
         tempMenuItem = tempDropDownMenu.MenuItems.Add("Write parameters of displayed directoy and sub-directories")
-        tempMenuItem.Index = 2
+        tempMenuItem.Index = ParameterSubset.NodeAndChildParameter
         AddHandler tempMenuItem.Click, AddressOf DropDownMenu_Click
 
         tempToolBarButton.DropDownMenu = tempDropDownMenu
@@ -495,28 +495,28 @@ Public Class CToolBar
             End If
 
             Dim tempReadMenuItems As Menu.MenuItemCollection = tempReadToolButton.DropDownMenu.MenuItems
-            ' Item 0 covers the whole tree below the root, item 2 the selected node and its
-            ' subtree, and item 1 the selected node only.
-            tempReadMenuItems(0).Enabled = IsNodeReadable(tempRootNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
-            tempReadMenuItems(2).Enabled = IsNodeReadable(Me.m_SelTreeNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
-            tempReadMenuItems(1).Enabled = IsNodeReadable(Me.m_SelTreeNode, NodeChildOption.JustBaseNode, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
+            ' AllParameter covers the whole tree below the root, NodeAndChildParameter the selected
+            ' node and its subtree, and NodeParameter the selected node only.
+            tempReadMenuItems(ParameterSubset.AllParameter).Enabled = IsNodeReadable(tempRootNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
+            tempReadMenuItems(ParameterSubset.NodeAndChildParameter).Enabled = IsNodeReadable(Me.m_SelTreeNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
+            tempReadMenuItems(ParameterSubset.NodeParameter).Enabled = IsNodeReadable(Me.m_SelTreeNode, NodeChildOption.JustBaseNode, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
 
             ' Set WriteParameter Buttons and related menu.
             Dim tempWriteMenuItems As Menu.MenuItemCollection = tempWriteToolButton.DropDownMenu.MenuItems
-            tempWriteMenuItems(0).Enabled = IsNodeWriteable(tempRootNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
-            tempWriteMenuItems(2).Enabled = IsNodeWriteable(Me.m_SelTreeNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
-            tempWriteMenuItems(1).Enabled = IsNodeWriteable(Me.m_SelTreeNode, NodeChildOption.JustBaseNode, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
+            tempWriteMenuItems(ParameterSubset.AllParameter).Enabled = IsNodeWriteable(tempRootNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
+            tempWriteMenuItems(ParameterSubset.NodeAndChildParameter).Enabled = IsNodeWriteable(Me.m_SelTreeNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
+            tempWriteMenuItems(ParameterSubset.NodeParameter).Enabled = IsNodeWriteable(Me.m_SelTreeNode, NodeChildOption.JustBaseNode, aLocked, aDisabled, aCommunicationIsSet, Me.m_UserLevel)
 
             ' A drop-down button stays usable as long as any of its menu entries is.
-            tempReadToolButton.Enabled = (tempReadMenuItems(0).Enabled Or tempReadMenuItems(2).Enabled Or tempReadMenuItems(1).Enabled)
-            tempWriteToolButton.Enabled = (tempWriteMenuItems(0).Enabled Or tempWriteMenuItems(2).Enabled Or tempWriteMenuItems(1).Enabled)
+            tempReadToolButton.Enabled = (tempReadMenuItems(ParameterSubset.AllParameter).Enabled Or tempReadMenuItems(ParameterSubset.NodeAndChildParameter).Enabled Or tempReadMenuItems(ParameterSubset.NodeParameter).Enabled)
+            tempWriteToolButton.Enabled = (tempWriteMenuItems(ParameterSubset.AllParameter).Enabled Or tempWriteMenuItems(ParameterSubset.NodeAndChildParameter).Enabled Or tempWriteMenuItems(ParameterSubset.NodeParameter).Enabled)
 
             If tempCyclicRefreshToolButton.Pushed Then
                 ' While refresh runs, the disabled state is passed as False, so disabling alone
                 ' cannot grey out a running refresh. Lock, communication and user level still can.
                 tempCyclicRefreshToolButton.Enabled = IsNodeReadable(Me.m_SelTreeNode, NodeChildOption.JustBaseNode, aLocked, False, aCommunicationIsSet, Me.m_UserLevel)
             Else
-                tempCyclicRefreshToolButton.Enabled = tempReadMenuItems(1).Enabled
+                tempCyclicRefreshToolButton.Enabled = tempReadMenuItems(ParameterSubset.NodeParameter).Enabled
             End If
 
             ' Set PrintButton and related menu.
@@ -526,8 +526,8 @@ Public Class CToolBar
             Dim tempPrintNode As Boolean = IsNodePrintable(Me.m_SelTreeNode, NodeChildOption.JustBaseNode, aLocked, aDisabled, Me.m_UserLevel)
             Dim tempPrintSubTree As Boolean = IsNodePrintable(Me.m_SelTreeNode, NodeChildOption.BaseAndAllDeeperSubNodes, aLocked, aDisabled, Me.m_UserLevel)
 
-            tempPrintMenuItems(0).Enabled = tempPrintNode
-            tempPrintMenuItems(1).Enabled = tempPrintSubTree
+            tempPrintMenuItems(PrintDropDownMenuItems.NodeParameter).Enabled = tempPrintNode
+            tempPrintMenuItems(PrintDropDownMenuItems.NodeAndChildParameter).Enabled = tempPrintSubTree
             ' Printing needs both a printable function in the working area and at least one
             ' printable subset.
             tempPrintButton.Enabled = Me.m_DtmFunctionPrintable And (tempPrintNode Or tempPrintSubTree)
